@@ -1,0 +1,18 @@
+/*
+ * Same values as TS1200_TemperatureRange; the seeding code writes these numbers as literals
+ * instead of reading this enum.
+ */
+namespace ZalriVo.Soldering
+{
+    using System;
+    using System.ComponentModel.DataAnnotations;
+    using System.ComponentModel.DataAnnotations.Schema;
+
+    [Serializable]
+    public enum TSUnknown_TemperatureRange
+    {
+        //In celsius units, the range is: 200 JC to 420?C
+        //In fahrenheit units, the range is: 392?F to 788?F
+        MinCentigrade = 200, MaxCentigrade = 420, MinFahrenheit = 392, MaxFahrenheit = 788,
+    }
+}

@@ -1,0 +1,79 @@
+using System;
+using System.ComponentModel;
+using System.Windows;
+using System.Windows.Controls;
+using System.Windows.Input;
+using BriteTra.QuickWorker;
+using BriteTra.ViewModel;
+
+namespace BriteTra
+{
+    /// <summary>
+    /// FindSolderingWindow.xaml 的交互逻辑
+    /// </summary>
+    public partial class FindSolderingWindow : Window
+    {
+        /// <summary>
+        /// Defined as a resource in the XAML so its DoWork, ProgressChanged and RunWorkerCompleted
+        /// handlers are wired there; only WorkerReportsProgress is enabled, so cancellation is not
+        /// available.
+        /// </summary>
+        private readonly BackgroundWorker _backgroundWorkerFindSolderings;
+        private readonly BelreRia _belreRia;
+
+        public FindSolderingWindow(BelreRia belreRia)
+        {
+            _belreRia = belreRia;
+            InitializeComponent();
+            Loaded += FindSolderingWindow_Loaded;
+            // FindResource must run after InitializeComponent, because the resource dictionary
+            // does not exist before it.
+            _backgroundWorkerFindSolderings =
+                (BackgroundWorker) FindResource("BackgroundWorkerFindSolderings");
+        }
+
+        void FindSolderingWindow_Loaded(object sender, RoutedEventArgs e)
+        {
+            // The wait cursor is application-wide and stays until RunWorkerCompleted clears it.
+            Mouse.OverrideCursor = Cursors.Wait;
+            _backgroundWorkerFindSolderings.RunWorkerAsync();
+        }
+
+        private void timerMainWindowInitialize_Tick(object sender, EventArgs e)
+        {
+        }
+
+        #region BackgroundWorkerFindSolderings
+        private void BackgroundWorkerFindSolderings_DoWork(object sender, DoWorkEventArgs e)
+        {
+            WorkerFindSolderings.DoWork(_belreRia, _backgroundWorkerFindSolderings);
+        }
+
+        private void BackgroundWorkerFindSolderings_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
+        {
+            if (e.Error != null)    //檢測是否有異常
+            {
+                MessageBox.Show(
+                    Application.Current.TryFindResource("MsgSearchingError").ToString());
+            }
+            Mouse.OverrideCursor = null;
+            // Always true, even after an error, so callers cannot tell a failed search from a
+            // successful one by the dialog result.
+            DialogResult = true;
+            Close();
+        }
+
+        private void BackgroundWorkerFindSolderings_ProgressChanged(object sender, ProgressChangedEventArgs e)
+        {
+            ProgressBar.Value = e.ProgressPercentage;
+        }
+
+        private void ButtonBeginSearch_Click(object sender, RoutedEventArgs e)
+        {
+            // RunWorkerAsync throws InvalidOperationException if the search started on Loaded is
+            // still busy.
+            _backgroundWorkerFindSolderings.RunWorkerAsync();
+        }
+        #endregion
+    }
+}

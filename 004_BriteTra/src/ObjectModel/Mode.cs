@@ -1,0 +1,8 @@
+namespace BriteTra.ObjectModel {
+    /// <summary>
+    /// Holds no members or state.
+    /// </summary>
+    public class Mode {
+
+    }
+}
