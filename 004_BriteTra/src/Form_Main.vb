@@ -87,7 +87,7 @@ Public Class Form_Main
             Manager.RefreshCache()
             PictureBox_Main.Invalidate()
         Catch ex As InvalidBitmapException
-            MessageManager.Update("Fehler beim Laden des Bildes:" & Environment.NewLine & ex.Message, , False)
+            MessageManager.Update("Fehler beim Laden des Bildes:" & Environment.NewLine & ex.Message, False)
         End Try
     End Sub
     Private Sub MessageChanged()
