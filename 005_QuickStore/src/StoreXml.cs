@@ -103,8 +103,8 @@ namespace QuickStore
                         ForceShutdown = false,
 
                         SolderingWorkStatusDetail = solderingWorkStatus,
-                        AutoHibernateTimeUnit = TimeUnitLevel.Min10,
-                        ChannelUnit = ChannelUnitLevel.Both,
+                        AutoHibernateTimeUnit = TimeUnitLevel.Minute,
+                        ChannelUnit = ChannelUnitLevel.CH0,
 
                     };
 
@@ -198,8 +198,8 @@ namespace QuickStore
                     ForceShutdown = false,
 
                     SolderingWorkStatusDetail = solderingWorkStatus,
-                    AutoHibernateTimeUnit = TimeUnitLevel.Min10,
-                    ChannelUnit = ChannelUnitLevel.Both,
+                    AutoHibernateTimeUnit = TimeUnitLevel.Minute,
+                    ChannelUnit = ChannelUnitLevel.CH0,
 
                 };
 

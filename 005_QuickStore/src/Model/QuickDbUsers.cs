@@ -54,7 +54,7 @@ namespace QuickStore.Model
 
                 // Every update forces the state to Offline and stamps the current local time,
                 // whatever the caller passed.
-                user.UserLoginState = UserLoginStateLevel.Offline;
+                user.UserLoginState = UserLoginStateLevel.UserLoginOff;
                 user.UserAuthority = currUser.UserAuthority;
                 user.LoginOnTime = DateTime.Now;
                 QuickContextSoldering.UpdateUserLogin(context, user);
@@ -75,7 +75,7 @@ namespace QuickStore.Model
                 user.UserSalt = userSalt;
                 user.UserPassword = userPassword;
 
-                user.UserLoginState = UserLoginStateLevel.Offline;
+                user.UserLoginState = UserLoginStateLevel.UserLoginOff;
                 user.UserAuthority = authorityLevel;
                 user.LoginOnTime = DateTime.Now;
                 context.UserLogins.Add(user);

@@ -1,9 +1,7 @@
 using System;
-using ZalriVo.Setting;
 using ZalriVo;
 using ZalriVo.Soldering;
 using QuickStore.GlobalSettings;
-using QuickStore.Models;
 using System.Data.Entity;
 
 namespace QuickStore.Model
