@@ -181,7 +181,7 @@ namespace ZalriVo
             TotalSolderingSetting totalSolderingSetting = new TotalSolderingSetting(
                 totalSolderingSettingId: 1,
                 categoryId: category.CategoryId,
-                categoryName: TS_Type.TSUnknown.ToString())
+                productName: TS_Type.TSUnknown.ToString())
                 {
                     ProductNumber = 1,
                     IsFahrenheit = false,
