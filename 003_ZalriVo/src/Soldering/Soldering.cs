@@ -12,7 +12,7 @@ using System.Collections;
 
 namespace ZalriVo.Soldering
 {
-    [Serializable]
+    [Serializable, System.Xml.Serialization.XmlInclude(typeof(SolderingTs))]
     public class Soldering : Product
     {
         #region Fields
