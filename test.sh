@@ -4,10 +4,12 @@ set -e
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build SolderingManager.slnx -nologo -v q
+# Mono opens the pseudo-terminal of the station stand-in only with this preloaded (stubs/ptyioctl).
+gcc -shared -fPIC -o stubs/ptyioctl/libptyioctl.so stubs/ptyioctl/ptyioctl.c -ldl
 RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 PASSED=0; FAILED=0
 for DLL in $(ls -d */*Tests/bin/Debug/net48/*Tests.dll); do
-  OUT=$(xvfb-run -a mono "$RUNNER" "$DLL" -noshadow 2>&1) || true
+  OUT=$(LD_PRELOAD=$PWD/stubs/ptyioctl/libptyioctl.so xvfb-run -a mono "$RUNNER" "$DLL" -noshadow 2>&1) || true
   echo "$OUT"
   T=$(echo "$OUT" | grep -oP 'Total: \K[0-9]+' | tail -1); F=$(echo "$OUT" | grep -oP 'Failed: \K[0-9]+' | tail -1)
   E=$(echo "$OUT" | grep -oP 'Errors: \K[0-9]+' | tail -1)
