@@ -1,0 +1,71 @@
+using System.Globalization;
+using System.Windows.Controls;
+using ZalriVo.Soldering;
+
+namespace QuickWindows.ValidationRules
+{
+    /// <summary>
+    /// A temperature typed into a TextBox must be a whole number inside the range of the current
+    /// unit; the defaults are the TS1200 range, 200-420 C and 392-788 F.
+    /// </summary>
+    public class TemperatureValidationRule : ValidationRule
+    {
+        public TemperatureValidationRule()
+        {
+            MinCentigrade = 200; MaxCentigrade = 420; MinFahrenheit = 392; MaxFahrenheit = 788;
+        }
+
+        public int MinCentigrade { get; set; }
+        public int MaxCentigrade { get; set; }
+        public int MinFahrenheit { get; set; }
+        public int MaxFahrenheit { get; set; }
+        public UnitLevel CurrTemperatureUnit { get; set; }
+
+        public override ValidationResult Validate(object value, CultureInfo cultureInfo)
+        {
+            return CurrTemperatureUnit == UnitLevel.Centigrade
+                ? RangeRule.Check(value, MinCentigrade, MaxCentigrade)
+                : RangeRule.Check(value, MinFahrenheit, MaxFahrenheit);
+        }
+    }
+
+    /// <summary>
+    /// An alarm offset: 2-99 C or 4-198 F, as the stations' alarm ranges.
+    /// </summary>
+    public class AlarmTemperatureValidationRule : ValidationRule
+    {
+        public UnitLevel CurrTemperatureUnit { get; set; }
+
+        public override ValidationResult Validate(object value, CultureInfo cultureInfo)
+        {
+            return CurrTemperatureUnit == UnitLevel.Centigrade ? RangeRule.Check(value, 2, 99) : RangeRule.Check(value, 4, 198);
+        }
+    }
+
+    /// <summary>
+    /// A hibernate time: 0-59 seconds, or minutes that still fit in the station's byte once 59 is
+    /// added to them (BelreRia.ModbusWrite_HibernateTime), 1-196.
+    /// </summary>
+    public class TimeValidationRule : ValidationRule
+    {
+        public TimeUnitLevel TimeUnit { get; set; }
+
+        public override ValidationResult Validate(object value, CultureInfo cultureInfo)
+        {
+            return TimeUnit == TimeUnitLevel.Second ? RangeRule.Check(value, 0, 59) : RangeRule.Check(value, 1, 196);
+        }
+    }
+
+    internal static class RangeRule
+    {
+        public static ValidationResult Check(object value, int min, int max)
+        {
+            int number;
+            if (!int.TryParse(value as string, out number) || number < min || number > max)
+            {
+                return new ValidationResult(false, string.Format("{0} - {1}", min, max));
+            }
+            return ValidationResult.ValidResult;
+        }
+    }
+}
