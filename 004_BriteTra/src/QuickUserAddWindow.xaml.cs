@@ -37,11 +37,11 @@ namespace BriteTra
             // The indices follow the order of the items in XAML: 0 is Operator, 1 is Admin.
             if (ComboBoxUserAuthorityLevel.SelectedIndex == 0)
             {
-                _userAuthorityLevel = UserAuthorityLevel.Operator;
+                _userAuthorityLevel = UserAuthorityLevel.UserAuthorityStaff;
             }
             else if (ComboBoxUserAuthorityLevel.SelectedIndex == 1)
             {
-                _userAuthorityLevel = UserAuthorityLevel.Admin;
+                _userAuthorityLevel = UserAuthorityLevel.UserAuthorityNormalAdministrator;
             }
         }
 

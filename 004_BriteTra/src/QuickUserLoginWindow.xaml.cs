@@ -27,14 +27,14 @@ namespace BriteTra
 
             // Only a logged-in SuperAdmin sees user management; selecting another user is hidden
             // while logged in.
-            if (_currUser.UserLoginState == ZalriVo.User.UserLoginStateLevel.LoginOn)
+            if (_currUser.UserLoginState == ZalriVo.User.UserLoginStateLevel.UserLoginOn)
             {
 
                 ButtonLoginOn.IsEnabled = false;
                 ButtonLoginOff.IsEnabled = true;
                 ButtonSelectUser.Visibility = Visibility.Hidden;
 
-                if (_currUser.UserAuthority == ZalriVo.User.UserAuthorityLevel.SuperAdmin)
+                if (_currUser.UserAuthority == ZalriVo.User.UserAuthorityLevel.UserAuthoritySuperAdministrator)
                 {
                     ButtonUserManage.Visibility = Visibility.Visible;
                 }
@@ -71,12 +71,12 @@ namespace BriteTra
             // The typed password is hashed with the stored salt and compared to the stored hash.
             if (QuickEncryptPassWord.EncryptPwd(PasswordBoxUserPassword.Password, salt) == _currUser.UserPassword)
             {
-                _currUser.UserLoginState = ZalriVo.User.UserLoginStateLevel.LoginOn;
+                _currUser.UserLoginState = ZalriVo.User.UserLoginStateLevel.UserLoginOn;
                 ButtonLoginOn.IsEnabled = false;
                 ButtonLoginOff.IsEnabled = true;
                 ButtonSelectUser.Visibility = Visibility.Hidden;
 
-                if (_currUser.UserAuthority == ZalriVo.User.UserAuthorityLevel.SuperAdmin)
+                if (_currUser.UserAuthority == ZalriVo.User.UserAuthorityLevel.UserAuthoritySuperAdministrator)
                 {
                     ButtonUserManage.Visibility = Visibility.Visible;
                 }
@@ -98,7 +98,7 @@ namespace BriteTra
 
         private void ButtonLoginOff_Click(object sender, RoutedEventArgs e)
         {
-            _currUser.UserLoginState = ZalriVo.User.UserLoginStateLevel.LoginOFF;
+            _currUser.UserLoginState = ZalriVo.User.UserLoginStateLevel.UserLoginOff;
             ButtonLoginOn.IsEnabled = true;
             ButtonLoginOff.IsEnabled = false;
             ButtonSelectUser.Visibility = Visibility.Visible;

@@ -72,7 +72,7 @@ namespace BriteTra
         private void ButtonDeleteUser_Click(object sender, RoutedEventArgs e)
         {
             // A SuperAdmin can never be deleted from this window.
-            if (_selectUser.UserAuthority == UserAuthorityLevel.SuperAdmin)
+            if (_selectUser.UserAuthority == UserAuthorityLevel.UserAuthoritySuperAdministrator)
             {
                 MessageBox.Show(App.Current.TryFindResource("MsgNoDeleteSuperAdmin").ToString());
                 return;

@@ -52,12 +52,12 @@ namespace BriteTra
 			InitializeTextBoxValidationRule();
 
 			// 對比操作權限
-			if (currentUserLogin.UserAuthority == UserAuthorityLevel.系統開發者
-				| currentUserLogin.UserAuthority == UserAuthorityLevel.系統管理員)
+			if (currentUserLogin.UserAuthority == UserAuthorityLevel.UserAuthoritySuperAdministrator
+				| currentUserLogin.UserAuthority == UserAuthorityLevel.UserAuthorityNormalAdministrator)
 			{
 				// A developer or administrator account can edit only while its login is in the
 				// active state.
-				if (currentUserLogin.UserLoginState == UserLoginStateLevel.活動中)
+				if (currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
 				{
 					this.TabControlMidAuthority.IsEnabled = true;
 				}
@@ -162,7 +162,7 @@ namespace BriteTra
 				HibernateDisableRadioButton.IsChecked = true;
 			}
 
-			if (_soldering.AutoHibernateTimeUnit == TimeUnitLevel.分)
+			if (_soldering.AutoHibernateTimeUnit == TimeUnitLevel.Minute)
 			{
 				AutoHibernateMinuteRadioButton.IsChecked = true;
 			}
@@ -198,7 +198,7 @@ namespace BriteTra
 			// Initialize TextBox validation rule
 			// 1.0 Temperature range
 			// 1.1 Warning! TS-1200 Series temperature range 200~420 c°.
-			if (_soldering.Type == TS_Type.TS_1200 | _soldering.Type == TS_Type.UNKNOWN)
+			if (_soldering.Type == TS_Type.TS1200 | _soldering.Type == TS_Type.TSUnknown)
 			{
 				// Only the range limits are changed here. The unit is set separately below, so the
 				// two steps can run in either order.
@@ -211,33 +211,33 @@ namespace BriteTra
 			// 1.2 Modify temperature unit
 			if (_soldering.IsFahrenheit == false)
 			{
-				DoModifyTextBoxValidationRuleTempUnit(setTempTextBox, UnitLevel.攝氏);
-				DoModifyTextBoxValidationRuleTempUnit(ch1TempTextBox, UnitLevel.攝氏);
-				DoModifyTextBoxValidationRuleTempUnit(ch2TempTextBox, UnitLevel.攝氏);
-				DoModifyTextBoxValidationRuleTempUnit(ch3TempTextBox, UnitLevel.攝氏);
+				DoModifyTextBoxValidationRuleTempUnit(setTempTextBox, UnitLevel.Centigrade);
+				DoModifyTextBoxValidationRuleTempUnit(ch1TempTextBox, UnitLevel.Centigrade);
+				DoModifyTextBoxValidationRuleTempUnit(ch2TempTextBox, UnitLevel.Centigrade);
+				DoModifyTextBoxValidationRuleTempUnit(ch3TempTextBox, UnitLevel.Centigrade);
 
-				DoModifyTextBoxValidationRuleAlarmTempUnit(upAlarmTemperatureTextBox, UnitLevel.攝氏);
-				DoModifyTextBoxValidationRuleAlarmTempUnit(downAlarmTemperatureTextBox, UnitLevel.攝氏);
+				DoModifyTextBoxValidationRuleAlarmTempUnit(upAlarmTemperatureTextBox, UnitLevel.Centigrade);
+				DoModifyTextBoxValidationRuleAlarmTempUnit(downAlarmTemperatureTextBox, UnitLevel.Centigrade);
 			}
 			else
 			{
-				DoModifyTextBoxValidationRuleTempUnit(setTempTextBox, UnitLevel.華氏);
-				DoModifyTextBoxValidationRuleTempUnit(ch1TempTextBox, UnitLevel.華氏);
-				DoModifyTextBoxValidationRuleTempUnit(ch2TempTextBox, UnitLevel.華氏);
-				DoModifyTextBoxValidationRuleTempUnit(ch3TempTextBox, UnitLevel.華氏);
+				DoModifyTextBoxValidationRuleTempUnit(setTempTextBox, UnitLevel.Fahrenheit);
+				DoModifyTextBoxValidationRuleTempUnit(ch1TempTextBox, UnitLevel.Fahrenheit);
+				DoModifyTextBoxValidationRuleTempUnit(ch2TempTextBox, UnitLevel.Fahrenheit);
+				DoModifyTextBoxValidationRuleTempUnit(ch3TempTextBox, UnitLevel.Fahrenheit);
 
-				DoModifyTextBoxValidationRuleAlarmTempUnit(upAlarmTemperatureTextBox, UnitLevel.華氏);
-				DoModifyTextBoxValidationRuleAlarmTempUnit(downAlarmTemperatureTextBox, UnitLevel.華氏);
+				DoModifyTextBoxValidationRuleAlarmTempUnit(upAlarmTemperatureTextBox, UnitLevel.Fahrenheit);
+				DoModifyTextBoxValidationRuleAlarmTempUnit(downAlarmTemperatureTextBox, UnitLevel.Fahrenheit);
 			}
 
 			// 2.0 Hibernate Time Unit
-			if (_soldering.AutoHibernateTimeUnit == TimeUnitLevel.分)
+			if (_soldering.AutoHibernateTimeUnit == TimeUnitLevel.Minute)
 			{
-				DoModifyTextBoxValidationRuleTimeUnit(hibernateTimeTextBox, TimeUnitLevel.分);
+				DoModifyTextBoxValidationRuleTimeUnit(hibernateTimeTextBox, TimeUnitLevel.Minute);
 			}
 			else
 			{
-				DoModifyTextBoxValidationRuleTimeUnit(hibernateTimeTextBox, TimeUnitLevel.秒);
+				DoModifyTextBoxValidationRuleTimeUnit(hibernateTimeTextBox, TimeUnitLevel.Second);
 			}
 		}
 
@@ -538,7 +538,7 @@ namespace BriteTra
 			{
 				bool result = _belreRia.ModbusWrite_SettingTemperature(_soldering, _soldering.SettingTemperature);
 				// ChannelUnit is changed only when the write succeeds.
-				if (result == true) _soldering.ChannelUnit = ChannelUnitLevel.錫爐;
+				if (result == true) _soldering.ChannelUnit = ChannelUnitLevel.CH0;
 			}
 		}
 
@@ -595,9 +595,9 @@ namespace BriteTra
 		private void AutoHibernateMinuteRadioButton_Checked(object sender, RoutedEventArgs e)
 		{
 			// 先更新Soldering.AutoHibernateTimeUnit
-			_soldering.AutoHibernateTimeUnit = TimeUnitLevel.分;
+			_soldering.AutoHibernateTimeUnit = TimeUnitLevel.Minute;
 			// 改變Validation Rule時間單位
-			DoModifyTextBoxValidationRuleTimeUnit(hibernateTimeTextBox, TimeUnitLevel.分);
+			DoModifyTextBoxValidationRuleTimeUnit(hibernateTimeTextBox, TimeUnitLevel.Minute);
 			// 更新BindingExpression
 			BindingExpression binding = hibernateTimeTextBox.GetBindingExpression(TextBox.TextProperty);
 			binding.UpdateSource();
@@ -606,9 +606,9 @@ namespace BriteTra
 		private void AutoHibernateSecondRadioButton_Checked(object sender, RoutedEventArgs e)
 		{
 			// 先更新Soldering.AutoHibernateTimeUnit
-			_soldering.AutoHibernateTimeUnit = TimeUnitLevel.秒;
+			_soldering.AutoHibernateTimeUnit = TimeUnitLevel.Second;
 			// 改變Validation Rule時間單位
-			DoModifyTextBoxValidationRuleTimeUnit(hibernateTimeTextBox, TimeUnitLevel.秒);
+			DoModifyTextBoxValidationRuleTimeUnit(hibernateTimeTextBox, TimeUnitLevel.Second);
 			// 更新BindingExpression
 			BindingExpression binding = hibernateTimeTextBox.GetBindingExpression(TextBox.TextProperty);
 			binding.UpdateSource();

@@ -106,8 +106,8 @@ namespace BriteTra
             this.Closing += this.SolderingMainWindow_Closing;
 
             this._isDataGridNotEdit = true;
-            // Only a Wholesupper login may edit the grid; every other level gets a read-only grid.
-            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.Wholesupper)
+            // Only a logged-in user may edit the grid; every other level gets a read-only grid.
+            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
             {
                 this.DataGridEditSolderings.IsEnabled = true;
             }
@@ -282,7 +282,7 @@ namespace BriteTra
             this.StackPanelCurrentUserLogin.DataContext = this._currentUserLogin;
 
             // 禁用编辑功能.
-            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.Wholesupper)
+            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
             {
                 this.DataGridEditSolderings.IsEnabled = true;
             }
@@ -311,11 +311,11 @@ namespace BriteTra
         /// <param name="e">ExecutedRoutedEventArgs 类型变量, 表示事件数据.</param>
         private void ShowUserLoginOffWindowCommand_Executed(object sender, ExecutedRoutedEventArgs e)
         {
-            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.Wholesupper)
+            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
             {
                 // Log off changes the state on the shared login object instead of replacing it, so
                 // the status bar binding updates without a rebind.
-                this._currentUserLogin.UserLoginState = UserLoginStateLevel.None;
+                this._currentUserLogin.UserLoginState = UserLoginStateLevel.UserLoginOff;
                 this.DataGridEditSolderings.IsEnabled = false;
             }
             e.Handled = true;  // 表示此事件已完全处理，并且不应将其进一步发送。如果此处理应停止路由，请设置 true ; 否则为 false.
@@ -329,8 +329,8 @@ namespace BriteTra
         /// <param name="e">CanExecuteRoutedEventArgs 类型变量, 表示事件数据.</param>
         private void ShowUserLoginOffWindowCommand_CanExecute(object sender, CanExecuteRoutedEventArgs e)
         {
-            // Log off is offered only while logged in as Wholesupper.
-            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.Wholesupper)
+            // Log off is offered only while logged in.
+            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
             {
                 e.CanExecute = true;
             }
@@ -374,7 +374,7 @@ namespace BriteTra
         /// <param name="e">CanExecuteRoutedEventArgs 类型变量, 表示事件数据.</param>
         private void UpdateSolderingInUseCommand_CanExecute(object sender, CanExecuteRoutedEventArgs e)
         {
-            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.Wholesupper)
+            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
             {
                 e.CanExecute = true;
             }
@@ -404,7 +404,7 @@ namespace BriteTra
         /// <param name="e">CanExecuteRoutedEventArgs 类型变量, 表示事件数据.</param>
         private void ShowQuickSerialPortWindowCommand_CanExecute(object sender, CanExecuteRoutedEventArgs e)
         {
-            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.Wholesupper)
+            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
             {
                 e.CanExecute = true;
             }
@@ -434,7 +434,7 @@ namespace BriteTra
         /// <param name="e">CanExecuteRoutedEventArgs 类型变量, 表示事件数据.</param>
         private void ShowRecordTempSettingWindowCommand_CanExecute(object sender, CanExecuteRoutedEventArgs e)
         {
-            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.Wholesupper)
+            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
             {
                 e.CanExecute = true;
             }
@@ -472,9 +472,9 @@ namespace BriteTra
         /// <param name="e">CanExecuteRoutedEventArgs 类型变量, 表示事件数据.</param>
         private void ShowQuickRunWindowCommand_CanExecute(object sender, CanExecuteRoutedEventArgs e)
         {
-            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.Wholesupper)
+            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
             {
-                // For Wholesupper, Run is available only while no grid cell is being edited.
+                // For a logged-in user, Run is available only while no grid cell is being edited.
                 e.CanExecute = this._isDataGridNotEdit;
             }
             else
@@ -520,7 +520,7 @@ namespace BriteTra
         /// <param name="e">CanExecuteRoutedEventArgs 类型变量, 表示事件数据.</param>
         private void ShowTotalSolderingsHighAuthorityWindowCommand_CanExecute(object sender, CanExecuteRoutedEventArgs e)
         {
-            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.Wholesupper)
+            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
             {
                 e.CanExecute = true;
             }
@@ -565,7 +565,7 @@ namespace BriteTra
         /// <param name="e">CanExecuteRoutedEventArgs 类型变量, 表示事件数据.</param>
         private void ShowTotalSolderingsMidAuthorityWindowCommand_CanExecute(object sender, CanExecuteRoutedEventArgs e)
         {
-            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.Wholesupper)
+            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
             {
                 e.CanExecute = true;
             }
@@ -610,7 +610,7 @@ namespace BriteTra
         /// <param name="e">CanExecuteRoutedEventArgs 类型变量, 表示事件数据.</param>
         private void ShowTotalSolderingsLowAuthorityWindowCommand_CanExecute(object sender, CanExecuteRoutedEventArgs e)
         {
-            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.Wholesupper)
+            if (this._currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
             {
                 e.CanExecute = true;
             }

@@ -41,9 +41,9 @@ namespace BriteTra
             ListBoxSolderings.ItemsSource = _solderings;
             TabControlLowAuthority.DataContext = _totalSolderingSetting;
 
-            // Any authority level may use this window, but only while Online. Offline users also
+            // Any authority level may use this window, but only while logged in. Offline users also
             // lose the select buttons, while Quit stays enabled.
-            if (currentUserLogin.UserLoginState == UserLoginStateLevel.Online)
+            if (currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
             {
                 GridLowAuthorityTotalSoldering.IsEnabled = true;
             }

@@ -54,13 +54,13 @@ namespace BriteTra
             // PropertyChanged, the clamped values show up in the boxes.
             InitializeTextBoxValidationRule();
             //按照权限加载用户可操作的数据
-            if (currentUserLogin.UserAuthority == UserAuthorityLevel.SeniorSupervisor || currentUserLogin.UserAuthority == UserAuthorityLevel.CommonSupervisor)
+            if (currentUserLogin.UserAuthority == UserAuthorityLevel.UserAuthoritySuperAdministrator || currentUserLogin.UserAuthority == UserAuthorityLevel.UserAuthorityNormalAdministrator)
             {
                 //已登录允许操作
-                if (currentUserLogin.UserLoginState == UserLoginStateLevel.LoginSucceed)
+                if (currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
                 {
                     // The settings area and the selection buttons are enabled only for a
-                    // SeniorSupervisor or CommonSupervisor whose login state is LoginSucceed. Quit
+                    // super or normal administrator who is logged in. Quit
                     // always stays enabled, so the window can still be closed and saved.
                     midAuthorityTotalSolderingGrid.IsEnabled = true;
                     selectAllButton.IsEnabled = true;
@@ -748,12 +748,12 @@ namespace BriteTra
                     return;
                 }
                 Cursor = Cursors.AppStarting;
-                // If any selected station is a TS1200_HCS or a TSE1200_HCS, the narrower range
+                // If any selected station is a TS1200, the narrower range
                 // below applies.
                 bool isHCS1200 = false;
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200_HCS || solderingView.Type == TS_Type.TSE1200_HCS)
+                    if (solderingView.Type == TS_Type.TS1200 || solderingView.Type == TS_Type.TS1200)
                     {
                         isHCS1200 = true;
                         break;
@@ -780,16 +780,16 @@ namespace BriteTra
                         }
                     }
                 }
-                // When the value is out of range, only the TS1200_HCS and TSE1200_HCS stations are
+                // When the value is out of range, only the TS1200 stations are
                 // skipped. Other selected stations still receive the value, and the message
                 // afterwards reports the skip.
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200_HCS && isOverRange)
+                    if (solderingView.Type == TS_Type.TS1200 && isOverRange)
                     {
                         continue;
                     }
-                    if ((solderingView.Type == TS_Type.TSE1200_HCS) && isOverRange)
+                    if ((solderingView.Type == TS_Type.TS1200) && isOverRange)
                     {
                         continue;
                     }
@@ -801,7 +801,7 @@ namespace BriteTra
                             solderingView.SettingTemperature = _totalSolderingSetting.SettingTemperature;
                             // After a successful write, the station's displayed channel is
                             // switched to the set-temperature unit.
-                            solderingView.ChannelUnit = ChannelUnitLevel.SettingUnit;
+                            solderingView.ChannelUnit = ChannelUnitLevel.CH0;
                         }
                     }
                 }
@@ -847,7 +847,7 @@ namespace BriteTra
                 bool isHCS1200 = false;
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200_HCS || solderingView.Type == TS_Type.TSE1200_HCS)
+                    if (solderingView.Type == TS_Type.TS1200 || solderingView.Type == TS_Type.TS1200)
                     {
                         isHCS1200 = true;
                         break;
@@ -873,11 +873,11 @@ namespace BriteTra
                 }
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200_HCS && isOverRange)
+                    if (solderingView.Type == TS_Type.TS1200 && isOverRange)
                     {
                         continue;
                     }
-                    if ((solderingView.Type == TS_Type.TSE1200_HCS) && isOverRange)
+                    if ((solderingView.Type == TS_Type.TS1200) && isOverRange)
                     {
                         continue;
                     }
@@ -926,7 +926,7 @@ namespace BriteTra
                 bool isHCS1200 = false;
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200_HCS || solderingView.Type == TS_Type.TSE1200_HCS)
+                    if (solderingView.Type == TS_Type.TS1200 || solderingView.Type == TS_Type.TS1200)
                     {
                         isHCS1200 = true;
                         break;
@@ -952,11 +952,11 @@ namespace BriteTra
                 }
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200_HCS && isOverRange)
+                    if (solderingView.Type == TS_Type.TS1200 && isOverRange)
                     {
                         continue;
                     }
-                    if (solderingView.Type == TS_Type.TSE1200_HCS && isOverRange)
+                    if (solderingView.Type == TS_Type.TS1200 && isOverRange)
                     {
                         continue;
                     }
@@ -1007,7 +1007,7 @@ namespace BriteTra
                 bool isHCS1200 = false;
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200_HCS || solderingView.Type == TS_Type.TSE1200_HCS)
+                    if (solderingView.Type == TS_Type.TS1200 || solderingView.Type == TS_Type.TS1200)
                     {
                         isHCS1200 = true;
                         break;
@@ -1033,11 +1033,11 @@ namespace BriteTra
                 }
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200_HCS && isOverRange)
+                    if (solderingView.Type == TS_Type.TS1200 && isOverRange)
                     {
                         continue;
                     }
-                    if (solderingView.Type == TS_Type.TSE1200_HCS && isOverRange)
+                    if (solderingView.Type == TS_Type.TS1200 && isOverRange)
                     {
                         continue;
                     }
@@ -1088,7 +1088,7 @@ namespace BriteTra
                 bool isHCS1200 = false;
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200_HCS || solderingView.Type == TS_Type.TSE1200_HCS)
+                    if (solderingView.Type == TS_Type.TS1200 || solderingView.Type == TS_Type.TS1200)
                     {
                         isHCS1200 = true;
                         break;
@@ -1114,11 +1114,11 @@ namespace BriteTra
                 }
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200_HCS && isOverRange)
+                    if (solderingView.Type == TS_Type.TS1200 && isOverRange)
                     {
                         continue;
                     }
-                    if (solderingView.Type == TS_Type.TSE1200_HCS && isOverRange)
+                    if (solderingView.Type == TS_Type.TS1200 && isOverRange)
                     {
                         continue;
                     }

@@ -46,11 +46,11 @@ namespace BriteTra
             ListBoxSolderings.ItemsSource = _solderings;
             TabControlHighAuthority.DataContext = _totalSolderingSetting;
 
-            // Only an Operator who is Online gets the controls; any other user or state disables
+            // Only a logged-in staff user gets the controls; any other user or state disables
             // them and the select buttons. Quit always stays enabled.
-            if (currentUserLogin.UserAuthority == UserAuthorityLevel.Operator)
+            if (currentUserLogin.UserAuthority == UserAuthorityLevel.UserAuthorityStaff)
             {
-                if (currentUserLogin.UserLoginState == UserLoginStateLevel.Online)
+                if (currentUserLogin.UserLoginState == UserLoginStateLevel.UserLoginOn)
                 {
                     GridHighAuthorityTotalSoldering.IsEnabled = true;
                 }

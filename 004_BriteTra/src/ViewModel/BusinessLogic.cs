@@ -4,7 +4,6 @@ using System.IO;
 using System.Reflection;
 using ZalriVo;
 using System.Windows;
-using System.Deployment.Application;
 using System.ServiceModel;
 
 namespace BriteTra.ViewModel
@@ -90,30 +89,14 @@ namespace BriteTra.ViewModel
        
 
         /// <summary>
-        /// Points the shared context at the .mdf beside the executable, or in the data folder of a
-        /// network deployment. This must run before any context is opened.
+        /// Points the shared context at the .mdf beside the executable. This must run before any context is opened.
         /// </summary>
         private void QuickContext_Initialize()
         {
             string path = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
 
-            //if the application was network deployed, use its data folder
-            if (ApplicationDeployment.IsNetworkDeployed)
-            {
-                try
-                {
-                    path = ApplicationDeployment.CurrentDeployment.DataDirectory; //data folder
-                }
-                catch (Exception ex)
-                {
-                    // On failure, path keeps the executable folder, so the connection string below
-                    // is still built from it.
-                    MessageBox.Show("Could not find .mdb file " + "Error message: " + ex.Message);
-                }
-            }
-
             //update base context connection string
-            QuickContext.QuickContextSoldering.ConnectionString = string.Format(@"server=(localdb)\v11.0;AttachDbFilename={0}{1}",
+            ZalriVo.QuickContext.QuickContextSoldering.ConnectionString = string.Format(@"server=(localdb)\v11.0;AttachDbFilename={0}{1}",
                                                                                      path, @"\ZalriVo.QuickContext.mdf");
         }
 
