@@ -7,12 +7,16 @@ namespace BriteTra {
         private double m_dStartTime;
         private double m_dRate;
 
-        [DllImport("Kernel32.dll")]
-        private static extern bool QueryPerformanceCounter(
-            out long lpPerformanceCount);
+        private static bool QueryPerformanceCounter(
+            out long lpPerformanceCount) {
+            lpPerformanceCount = System.Diagnostics.Stopwatch.GetTimestamp();
+            return true;
+        }
 
-        [DllImport("Kernel32.dll")]
-        private static extern bool QueryPerformanceFrequency(out long lpFrequency);
+        private static bool QueryPerformanceFrequency(out long lpFrequency) {
+            lpFrequency = System.Diagnostics.Stopwatch.Frequency;
+            return true;
+        }
 
         public PerformanceTimer() {
             long nTime;

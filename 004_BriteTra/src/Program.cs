@@ -32,7 +32,6 @@ namespace BriteTra {
             }
 
             Application.EnableVisualStyles();
-            Application.EnableRTLMirroring();
             Application.Run(new Display(dir));
         }
 
@@ -42,7 +41,7 @@ namespace BriteTra {
             string val = string.Format("\"{0}\" \"%L\"",
                 Assembly.GetExecutingAssembly().Location);
 
-            RegistryKey classesKey = Registry.ClassesRoot.OpenSubKey(@"Folder\Shell\", true);
+            RegistryKey classesKey = Registry.ClassesRoot.CreateSubKey(@"Folder\Shell\");
 
             RegistryKey key = classesKey.OpenSubKey(@"BriteTra", true);
             if (key == null) key = classesKey.CreateSubKey(@"BriteTra");
@@ -61,8 +60,10 @@ namespace BriteTra {
 
         private static void Unregister() {
             RegistryKey classesKey = Registry.ClassesRoot.OpenSubKey(@"Folder\Shell\", true);
-            classesKey.DeleteSubKeyTree("BriteTra");
-            classesKey.Close();
+            if (classesKey != null) {
+                classesKey.DeleteSubKeyTree("BriteTra", false);
+                classesKey.Close();
+            }
             Console.WriteLine("Unregistered");
         }
     }

@@ -27,6 +27,12 @@ namespace BriteTra.ObjectModel {
         public event EventHandler Changed;
 
 
+        /// <summary>
+        /// When set, the watchers of the index and its sections raise their events on this
+        /// object's thread.
+        /// </summary>
+        public System.ComponentModel.ISynchronizeInvoke SynchronizingObject { get; set; }
+
         public IList<String> WatchedPaths {
             // Hands out a read-only copy, so later watches do not show up in a list already
             // returned.
@@ -75,6 +81,7 @@ namespace BriteTra.ObjectModel {
                                    IO.NotifyFilters.LastWrite;
             // Only direct children raise events, matching the one level of folders scanned above.
             watcher.IncludeSubdirectories = false;
+            watcher.SynchronizingObject = SynchronizingObject;
 
             watcher.Changed += new IO.FileSystemEventHandler(WatcherChanged);
             watcher.Created += new IO.FileSystemEventHandler(WatcherCreated);
@@ -110,6 +117,8 @@ namespace BriteTra.ObjectModel {
             _sectionList.Add(s);
 
             _dirty = true;
+            if (this.Changed != null)
+                this.Changed(this, EventArgs.Empty);
         }
 
         private void WatcherDeleted(object sender, IO.FileSystemEventArgs e) {

@@ -112,6 +112,7 @@ namespace BriteTra.ObjectModel {
             // Only this folder is watched, so e.Name in the handlers is a bare file name that
             // matches the _entries keys.
             _watcher.IncludeSubdirectories = false;
+            _watcher.SynchronizingObject = _index.SynchronizingObject;
             _watcher.Changed += new FileSystemEventHandler(WatcherChanged);
             _watcher.Created += new FileSystemEventHandler(WatcherCreated);
             _watcher.Deleted += new FileSystemEventHandler(WatcherDeleted);

@@ -319,6 +319,9 @@ namespace BriteTra.Visuals {
 				return;
 
 			ProcessStartInfo info = new ProcessStartInfo(entry.FullPath);
+			// Mono's shell execute does not hand a file to its program; xdg-open does.
+			if (Environment.OSVersion.Platform == PlatformID.Unix)
+				info = new ProcessStartInfo("xdg-open", "\"" + entry.FullPath + "\"");
 			info.WindowStyle = ProcessWindowStyle.Maximized;
 			Process.Start(info);
 		}

@@ -4,6 +4,7 @@ using Microsoft.DirectX;
 using Microsoft.DirectX.Direct3D;
 using CustomVertex=Microsoft.DirectX.Direct3D.CustomVertex;
 using BriteTra.ObjectModel;
+using BriteTra.Properties;
 using Font=System.Drawing.Font;
 
 namespace BriteTra.Visuals.Renderers {

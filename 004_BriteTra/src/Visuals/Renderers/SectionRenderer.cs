@@ -132,7 +132,7 @@ namespace BriteTra.Visuals.Renderers {
             Device.SetTexture(0, null);
             Device.SetStreamSource(0, _vb, 0);
             Device.VertexFormat = CustomVertex.PositionColoredTextured.Format;
-            Device.DrawPrimitives(PrimitiveType.TriangleList, 0, 2);
+            Device.DrawPrimitives(PrimitiveType.TriangleFan, 0, 2);
 
             // The text is offset by the scroll position and 4 px in from the header's corner.
             _fontName.DrawText(null, section.Name,
