@@ -4,6 +4,7 @@ using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
 using System.Threading;
+using System.Windows.Forms;
 using BriteTra.ObjectModel;
 using Microsoft.Win32;
 using Xunit;
@@ -44,6 +45,38 @@ public class BrowserTests {
             Assert.Equal(2, g.FileCount);
             Assert.Equal(g.Entries.Sum(e => (int)new FileInfo(e.FullPath).Length), g.TotalSize);
             Assert.True(changed);
+        } finally {
+            Directory.Delete(root, true);
+        }
+    }
+
+    [Fact]
+    public void DisplayDrawsTheThumbnailsOfTheFolder() {
+        string root = Path.Combine(Path.GetTempPath(), "browser-" + Guid.NewGuid().ToString("N"));
+        string red = Directory.CreateDirectory(Path.Combine(root, "Red")).FullName;
+        using (Bitmap b = new Bitmap(200, 200)) {
+            using (Graphics g = Graphics.FromImage(b)) g.Clear(Color.Red);
+            b.Save(Path.Combine(red, "red.png"), ImageFormat.Png);
+        }
+        try {
+            using (BriteTra.Display display = new BriteTra.Display(root))
+            using (Bitmap shot = new Bitmap(800, 600)) {
+                display.Show();
+                Color middle = Color.Empty;
+                for (int i = 0; i < 100 && middle.ToArgb() != Color.Red.ToArgb(); i++) {
+                    Application.DoEvents();
+                    Thread.Sleep(100);
+                    display.Controls[0].Invalidate();
+                    Application.DoEvents();
+                    using (Graphics g = Graphics.FromImage(shot)) {
+                        Point origin = display.PointToScreen(Point.Empty);
+                        g.CopyFromScreen(origin, Point.Empty, shot.Size);
+                    }
+                    // The first thumbnail of the first section, below its header.
+                    middle = shot.GetPixel(70, 115);
+                }
+                Assert.Equal(Color.Red.ToArgb(), middle.ToArgb());
+            }
         } finally {
             Directory.Delete(root, true);
         }
