@@ -59,7 +59,7 @@ namespace ZalriVo
             // The relative part is appended directly after the folder, so it has to begin with a
             // backslash.
             QuickContextTempRecord.ConnectionString
-                = string.Format("server=(localdb)\\v11.0;AttachDbFilename={0}{1}",
+                = string.Format("server=(localdb)\\v11.0;Integrated Security=True;AttachDbFilename={0}{1}",
                     path, @"\QuickDatabase\ZalriVo.QuickTempRecordContext.mdf");
         }
         /// <summary>
@@ -92,7 +92,7 @@ namespace ZalriVo
             path = Directory.GetParent(path).Parent.Parent.FullName;
 
             QuickContextSoldering.ConnectionString
-                = string.Format("server=(localdb)\\v11.0;AttachDbFilename={0}{1}",
+                = string.Format("server=(localdb)\\v11.0;Integrated Security=True;AttachDbFilename={0}{1}",
                     path, @"\QuickDatabase\ZalriVo.QuickContext.mdf");
         }
         /// <summary>

@@ -1,3 +1,8 @@
+/*
+ * STAND-IN for the message-box caption library that the manager's windows import; not part of the
+ * product. It keeps the OK caption and the registered state only and installs no window hook, so
+ * WPF message boxes keep the system caption.
+ */
 namespace System.Windows
 {
     /// <summary>

@@ -90,6 +90,9 @@ namespace BriteTra
 		{
 			// 與站號建立IsReceivingWriting
 			_soldering.IsReceivingWriting = true;
+			_timerWindowShutdown = new DispatcherTimer { Interval = TimeSpan.FromSeconds(1) };
+			_timerWindowShutdown.Tick += Timer_Tick;
+			_timerWindowShutdown.Start();
 		}
 
 		private void Timer_Tick(object sender, EventArgs e)
@@ -203,6 +206,7 @@ namespace BriteTra
 				// Only the range limits are changed here. The unit is set separately below, so the
 				// two steps can run in either order.
 				DoModifyTextBoxValidationRuleTS1200TempRange(setTempTextBox);
+				DoModifyTextBoxValidationRuleTS1200TempRange(TextBoxTechTemperature);
 				DoModifyTextBoxValidationRuleTS1200TempRange(ch1TempTextBox);
 				DoModifyTextBoxValidationRuleTS1200TempRange(ch2TempTextBox);
 				DoModifyTextBoxValidationRuleTS1200TempRange(ch3TempTextBox);
@@ -212,6 +216,7 @@ namespace BriteTra
 			if (_soldering.IsFahrenheit == false)
 			{
 				DoModifyTextBoxValidationRuleTempUnit(setTempTextBox, UnitLevel.Centigrade);
+				DoModifyTextBoxValidationRuleTempUnit(TextBoxTechTemperature, UnitLevel.Centigrade);
 				DoModifyTextBoxValidationRuleTempUnit(ch1TempTextBox, UnitLevel.Centigrade);
 				DoModifyTextBoxValidationRuleTempUnit(ch2TempTextBox, UnitLevel.Centigrade);
 				DoModifyTextBoxValidationRuleTempUnit(ch3TempTextBox, UnitLevel.Centigrade);
@@ -222,6 +227,7 @@ namespace BriteTra
 			else
 			{
 				DoModifyTextBoxValidationRuleTempUnit(setTempTextBox, UnitLevel.Fahrenheit);
+				DoModifyTextBoxValidationRuleTempUnit(TextBoxTechTemperature, UnitLevel.Fahrenheit);
 				DoModifyTextBoxValidationRuleTempUnit(ch1TempTextBox, UnitLevel.Fahrenheit);
 				DoModifyTextBoxValidationRuleTempUnit(ch2TempTextBox, UnitLevel.Fahrenheit);
 				DoModifyTextBoxValidationRuleTempUnit(ch3TempTextBox, UnitLevel.Fahrenheit);

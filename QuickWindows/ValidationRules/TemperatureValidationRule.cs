@@ -6,13 +6,13 @@ namespace QuickWindows.ValidationRules
 {
     /// <summary>
     /// A temperature typed into a TextBox must be a whole number inside the range of the current
-    /// unit; the defaults are the TS1200 range, 200-420 C and 392-788 F.
+    /// unit; the defaults are the range of the types other than TS1200, 100-480 C and 212-896 F.
     /// </summary>
     public class TemperatureValidationRule : ValidationRule
     {
         public TemperatureValidationRule()
         {
-            MinCentigrade = 200; MaxCentigrade = 420; MinFahrenheit = 392; MaxFahrenheit = 788;
+            MinCentigrade = 100; MaxCentigrade = 480; MinFahrenheit = 212; MaxFahrenheit = 896;
         }
 
         public int MinCentigrade { get; set; }

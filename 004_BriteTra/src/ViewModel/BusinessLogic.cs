@@ -96,7 +96,7 @@ namespace BriteTra.ViewModel
             string path = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
 
             //update base context connection string
-            ZalriVo.QuickContext.QuickContextSoldering.ConnectionString = string.Format(@"server=(localdb)\v11.0;AttachDbFilename={0}{1}",
+            ZalriVo.QuickContext.QuickContextSoldering.ConnectionString = string.Format(@"server=(localdb)\v11.0;Integrated Security=True;AttachDbFilename={0}{1}",
                                                                                      path, @"\ZalriVo.QuickContext.mdf");
         }
 
