@@ -108,6 +108,7 @@ namespace BriteTra
 		{
 			// This is cleared before SaveToDb_Single so the saved state already shows the window
 			// as no longer writing.
+			_timerWindowShutdown.Stop();
 			_soldering.IsReceivingWriting = false;
             _belreRia.SaveToDb_Single(_soldering);
 		}
