@@ -237,8 +237,8 @@ namespace ZalriVo
                 };
             #endregion
 
-                // HasError is copied from the detail's getter, which leaves out EsdAlarmError, so
-                // every seeded station gets false even though its EsdAlarmError is true.
+                // HasError is copied from the detail's getter, so every seeded station gets true,
+                // as its EsdAlarmError is true.
                 SolderingTs soldering = new SolderingTs
                 {
                     ProductId = i,

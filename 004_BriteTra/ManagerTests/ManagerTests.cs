@@ -107,6 +107,10 @@ public class ManagerTests : IClassFixture<ManagerFixture>
         station.SettingTemperature = 0;
         _belreRia.Update_AllBytes(station);
         Assert.Equal(320, station.SettingTemperature);
+        Assert.False(station.HasError);
+        // An ESD alarm alone (status byte 3, bit 0) is a fault.
+        station.Update_Status(new byte[] { 0, 0, 0, 1 });
+        Assert.True(station.HasError);
         Assert.False(_belreRia.ModbusWrite_SettingTemperature(_fixture.Station(2, true), 320));
     }
 

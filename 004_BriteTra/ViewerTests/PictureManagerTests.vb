@@ -18,6 +18,10 @@ Public Class PictureManagerTests
     <Fact>
     Public Sub PagesThroughTheFolderAndRotates()
         Dim Dir = MakeFolder()
+        ' A bare file name is taken from the working folder.
+        Directory.SetCurrentDirectory(Dir)
+        IOHelper.Initialize("a.png")
+        Assert.Equal(2, IOHelper.AllPaths.Length)
         IOHelper.Initialize(Path.Combine(Dir, "a.png"))
         ' Paging follows the order in which the folder lists its files.
         Dim First = IOHelper.AllPaths(0)
@@ -53,6 +57,35 @@ Public Class PictureManagerTests
         Assert.False(IOHelper.InitialPathExists)
         IOHelper.Initialize(Path.Combine(Dir, "missing.png"))
         Assert.False(IOHelper.InitialPathExists)
+    End Sub
+
+    <Fact>
+    Public Sub AGifKeepsAnimatingAfterTheTargetSizeChanges()
+        Dim Dir = MakeFolder()
+        ' Two 4x4 frames, red and blue, a tenth of a second each.
+        File.WriteAllBytes(Path.Combine(Dir, "c.gif"), Convert.FromBase64String("R0lGODlhBAAEAPAAAP8AAAAAACH5BAAKAAAAIf8LTkVUU0NBUEUyLjADAQAAACwAAAAABAAEAAACBISPCQUAIfkEAAoAAAAsAAAAAAQABACAAAD/AAAAAgSEjwkFADs="))
+        IOHelper.Initialize(Path.Combine(Dir, "c.gif"))
+        Dim Manager As New PictureManager
+        Manager.Initialize(400, 400)
+        Manager.ChangeTargetSize(300, 300)
+        Dim Changes = 0
+        AddHandler Manager.PictureChanged, Sub() Changes += 1
+        Threading.Thread.Sleep(600)
+        Assert.NotEqual(0, Changes)
+        Manager.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub SettingsSkipALineWithoutAnEqualsSign()
+        Dim Dir = MakeFolder()
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Dir)
+        Dim Value = "a"
+        Dim Settings As New SettingsManager(New PropertyBinder("Name", Function() Value, Sub(NewValue) Value = NewValue))
+        Settings.Save()
+        File.AppendAllText(Path.Combine(Dir, "BriteTra", "Settings.ini"), Environment.NewLine)
+        Value = "b"
+        Settings.Load()
+        Assert.Equal("a", Value)
     End Sub
 
     <Fact>

@@ -42,10 +42,16 @@ Public Class Animator
         FrameCount = NewImg.GetFrameCount( _
             Imaging.FrameDimension.Time)
         ReDim FrameDelays(FrameCount - 1)
-        ' Property &H5100 holds one 4-byte delay per frame, in hundredths of a second.
-        val = GetPropertyItem(NewImg, &H5100).Value()
+        ' Property &H5100 holds one 4-byte delay per frame, in hundredths of a second. A GIF
+        ' without it gets a delay of 0 for each frame.
+        If Array.IndexOf(NewImg.PropertyIdList, &H5100) < 0 Then
+            val = New Byte(FrameCount * 4 - 1) {}
+        Else
+            val = GetPropertyItem(NewImg, &H5100).Value()
+        End If
         For I = 0 To FrameCount - 1
-            I4 = I * 4
+            ' Mono's GDI+ gives only the current frame's delay, which then holds for every frame.
+            I4 = (I * 4) Mod val.Length
             ' Each delay is little-endian, so bytes 0A 00 00 00 give 10, which is a tenth of a
             ' second.
             FrameDelays(I) = val(I4) Or CInt(val(I4 + 1)) << 8 Or _
@@ -93,10 +99,14 @@ Public Class Animator
                 If CurrentFrame = FrameCount Then CurrentFrame = 0
                 ' SelectActiveFrame and FrameChanged handlers run on the animation thread while
                 ' the Img lock is held.
+                ' The lock is released even when a handler throws or the thread is aborted.
                 Threading.Monitor.Enter(Img)
-                Img.SelectActiveFrame(Drawing.Imaging.FrameDimension.Time, CurrentFrame)
-                RaiseEvent FrameChanged()
-                Threading.Monitor.Exit(Img)
+                Try
+                    Img.SelectActiveFrame(Drawing.Imaging.FrameDimension.Time, CurrentFrame)
+                    RaiseEvent FrameChanged()
+                Finally
+                    Threading.Monitor.Exit(Img)
+                End Try
             End If
             System.Threading.Thread.Sleep(50)
         End While
@@ -116,9 +126,12 @@ Public Class Animator
         Dim PropConverter As Type
         Dim RetVal As System.Drawing.Imaging.PropertyItem
         ' Reads the GDI+ image handle from a private field, because the native calls need it.
-        NatImg = DirectCast(Img.GetType().GetField( _
+        ' Mono's Image has no such field; there the public GetPropertyItem does the same.
+        Dim NatField = Img.GetType().GetField( _
             "nativeImage", Reflection.BindingFlags.NonPublic _
-            Or Reflection.BindingFlags.Instance).GetValue( _
+            Or Reflection.BindingFlags.Instance)
+        If NatField Is Nothing Then Return Img.GetPropertyItem(ItemID)
+        NatImg = DirectCast(NatField.GetValue( _
             Img), IntPtr)
         StatusVal = GdipGetPropertyItemSize( _
             New System.Runtime.InteropServices.HandleRef( _

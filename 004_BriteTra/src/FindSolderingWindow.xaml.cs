@@ -70,8 +70,8 @@ namespace BriteTra
 
         private void ButtonBeginSearch_Click(object sender, RoutedEventArgs e)
         {
-            // RunWorkerAsync throws InvalidOperationException if the search started on Loaded is
-            // still busy.
+            // A search still running, such as the one started on Loaded, is not started twice.
+            if (_backgroundWorkerFindSolderings.IsBusy) return;
             _backgroundWorkerFindSolderings.RunWorkerAsync();
         }
         #endregion

@@ -49,6 +49,8 @@ Public Class IOHelper
         End If
 
         If _InitialPathExists Then
+            ' A bare file name has no folder part, so the path is made full first.
+            InitialPath = IO.Path.GetFullPath(InitialPath)
             ' Verzeichnis des InitialPath finden und alle Dateien auflisten
             Dim AllPathsList As New List(Of String)
 

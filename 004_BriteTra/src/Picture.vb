@@ -97,8 +97,13 @@ Public Class Picture
         ' GDI+ needs the stream open for the image's whole lifetime, since frames are read from it
         ' during animation. The stream is released in Dispose.
         If _IsAnimated Then
-            _BipmStream = New IO.FileStream(_Path, IO.FileMode.Open)
-            _Bipm = Image.FromStream(_BipmStream)
+            _BipmStream = New IO.FileStream(_Path, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
+            Try
+                _Bipm = Image.FromStream(_BipmStream)
+            Catch
+                _BipmStream.Dispose()
+                Throw
+            End Try
             _Animator = New Animator(_Bipm)
 
         Else

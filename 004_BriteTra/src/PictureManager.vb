@@ -173,6 +173,7 @@ Public Class PictureManager
         PictureCache(_Index) = Nothing
 
         CheckCache(Mode)
+        LoadCurrent()
 
         RaiseEvent PictureChanged()
     End Sub
@@ -302,13 +303,14 @@ Public Class PictureManager
 
 #Region "Refresh Cache"
     ''' <summary>
-    ''' DisablePicture stays True while all slots are emptied and the current one is rebuilt, and
-    ''' PictureChanged is raised before it is reset.
+    ''' DisablePicture stays True while all slots are emptied and the current one is rebuilt and
+    ''' started, and PictureChanged is raised before it is reset.
     ''' </summary>
     Public Sub RefreshCache()
         _DisablePicture = True
         DisposeAllBipms()
         CheckCache()
+        LoadCurrent()
         RaiseEvent PictureChanged()
         _DisablePicture = False
     End Sub
@@ -390,7 +392,7 @@ Public Class PictureManager
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
             If disposing Then
-                DisposeAllBipms()
+                If Not PictureCache Is Nothing Then DisposeAllBipms()
                 PictureCache = Nothing
                 Paths = Nothing
                 _Index = Nothing

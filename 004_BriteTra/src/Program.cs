@@ -13,8 +13,13 @@ namespace BriteTra {
         [STAThread]
         static void Main(string[] args) {
             // The menu entry is rewritten on every start, before any argument is read, so its
-            // command follows wherever this executable now lives.
-            Register();
+            // command follows wherever this executable now lives. Without the rights to write it
+            // (an ordinary user), the browser starts with the entry as it is.
+            try {
+                Register();
+            } catch (UnauthorizedAccessException) {
+            } catch (System.Security.SecurityException) {
+            }
 
             string dir = null;
 

@@ -71,6 +71,7 @@ namespace BriteTra
 
         private void ButtonDeleteUser_Click(object sender, RoutedEventArgs e)
         {
+            if (_selectUser == null) return;
             // A SuperAdmin can never be deleted from this window.
             if (_selectUser.UserAuthority == UserAuthorityLevel.UserAuthoritySuperAdministrator)
             {
@@ -88,8 +89,9 @@ namespace BriteTra
             if (result == MessageBoxResult.OK)
             {
                 _quickUser.Delete(_selectUser);
-                // After a delete, the selection goes back to the user who opened the window.
-                _selectUser = _InitialUser;
+                // After a delete, the selection goes back to the user who opened the window,
+                // unless that user was the one deleted.
+                _selectUser = _users.Contains(_InitialUser) ? _InitialUser : null;
 
                 ListBoxSelectUsers.SelectedItem = _selectUser;
                 LabelHeaderUserName.DataContext = _selectUser;
@@ -100,6 +102,7 @@ namespace BriteTra
         {
             // Resets the selected user to the default password "000000" with a new salt and saves
             // at once, with no prompt.
+            if (_selectUser == null) return;
             var salt = QuickEncryptPassWord.CreateSalt();
             _selectUser.UserSalt = salt;
             _selectUser.UserPassword = QuickEncryptPassWord.EncryptPwd("000000", salt);

@@ -100,7 +100,8 @@ namespace BriteTra
         private void TextBox_PreviewMouseLeftButtonDown(object sender, MouseButtonEventArgs e)
         {
             TextBox textBox = sender as TextBox;
-            if (textBox == null)
+            // A box that already has focus takes the click as usual, to place the caret.
+            if (textBox == null || textBox.IsKeyboardFocusWithin)
                 return;
 
             // Taking focus here and marking the click handled stops the click from placing the

@@ -77,8 +77,9 @@ Namespace BriteTra
                 Dim NewLineList As New List(Of Line)
                 For Each NewLine In NewLines
                     ' Splits at the first "=", so "a=b=c" gives name "a" and value "b=c"; "a="
-                    ' gives a value of Nothing.
+                    ' gives a value of Nothing. A line without "=" is skipped.
                     Dim Index As Integer = NewLine.IndexOf("="c)
+                    If Index < 0 Then Continue For
                     Dim NewName As String = NewLine.Remove(Index)
                     Dim NewValue As String
                     If (Index = NewLine.Length - 1) Then

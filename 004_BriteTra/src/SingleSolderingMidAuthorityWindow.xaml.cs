@@ -713,8 +713,9 @@ namespace BriteTra
 		private void textBox_PreviewMouseLeftButtonDown(object sender, MouseButtonEventArgs e)
 		{
 			var textBox = sender as TextBox;
-			// Non-TextBox senders are ignored, so the click goes through unchanged.
-			if (textBox == null) return;
+			// Non-TextBox senders, and a box that already has focus, are ignored, so the click
+			// goes through unchanged and can place the caret.
+			if (textBox == null || textBox.IsKeyboardFocusWithin) return;
 
 			Keyboard.Focus(textBox);
 			e.Handled = true;

@@ -661,9 +661,9 @@ namespace BriteTra
                 SingleSolderingHistoryChartWindow win = new SingleSolderingHistoryChartWindow(this, solderingTs, this._businessLogic.QuickTempRecords);
                 win.ShowDialog();
             }
-            catch (Exception)
+            catch (Exception ex)
             { 
-                // do nothing.
+                MessageBox.Show(ex.Message);
             }
         }
 

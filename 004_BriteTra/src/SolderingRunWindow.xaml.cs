@@ -243,15 +243,12 @@ namespace BriteTra
 
         private void DataGridSolderingsInUse_LoadingRow(object sender, DataGridRowEventArgs e)
         {
-            // Row enabling is decided when a row is loaded; a row already shown does not change if
-            // the connection status changes later.
+            // Row enabling is decided when a row is loaded; refreshing the connection reloads the
+            // rows, so a row whose station has connected since is enabled again.
             SolderingTs curSoldering = (SolderingTs)e.Row.DataContext;
 
             // 当焊机未连接时，此行禁用一片灰色
-            if (curSoldering.IsConnectStatus == false)
-            {
-                e.Row.IsEnabled = false;
-            }
+            e.Row.IsEnabled = curSoldering.IsConnectStatus;
         }
 
         private void DataGridSolderingsInUse_LoadingRowDetails(object sender, DataGridRowDetailsEventArgs e)
@@ -259,10 +256,7 @@ namespace BriteTra
             SolderingTs curSoldering = (SolderingTs)e.Row.DataContext;
 
             // 当焊机未连接时，展开行禁用一片灰色
-            if (curSoldering.IsConnectStatus == false)
-            {
-                e.DetailsElement.IsEnabled = false;
-            }
+            e.DetailsElement.IsEnabled = curSoldering.IsConnectStatus;
         }
 
         private void ShowTotalSolderingsHighAuthorityWindowCommand_Executed(object sender, ExecutedRoutedEventArgs e)
@@ -409,16 +403,17 @@ namespace BriteTra
             Button btn = (Button)sender;
             SolderingTs curSoldering = (SolderingTs)btn.Tag;
 
-            // Any exception from building or showing the chart window is swallowed, so a failing
-            // chart does not take down the main window.
+            // Any exception from building or showing the chart window is shown and goes no
+            // further, so a failing chart does not take down the main window.
             try
             {
                 //新窗口：实时
                 SingleSolderingRealChartWindow win = new SingleSolderingRealChartWindow(curSoldering, _quickTempRecords);
                 win.ShowDialog();
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                System.Windows.MessageBox.Show(ex.Message);
             }
         }
 
@@ -435,8 +430,9 @@ namespace BriteTra
                 SingleSolderingHistoryChartWindow win = new SingleSolderingHistoryChartWindow(this, curSoldering, _quickTempRecords);
                 win.ShowDialog();
             }
-            catch (Exception)
+            catch (Exception ex)
             {
+                System.Windows.MessageBox.Show(ex.Message);
             }
         }
 
@@ -457,6 +453,9 @@ namespace BriteTra
 
                 // 更新已连接焊机的全部数据
                 _belreRia.Update_AllBytes_SolderingsConnected();
+
+                // Reloads the rows, so their enabling follows the new connection status.
+                DataGridSolderingsInUse.Items.Refresh();
             }
 
             // Mouse: Busy Status OFF
@@ -523,6 +522,7 @@ namespace BriteTra
             }
 
             var error = e.Error;
+            if (error != null) System.Windows.MessageBox.Show(error.Message);
         }
 
         // 【开始】记录焊机温度后台任务
@@ -540,10 +540,11 @@ namespace BriteTra
         // 【结束】记录焊机温度后台任务: 将实时温度信息写入文件
         private void BackgroundWorkerRecordTemp_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
         {
-            // Temperature records are written to file only when the worker was cancelled, which
-            // happens on window closing; a worker that ends by itself or with an error writes
-            // nothing.
-            if (e.Cancelled)
+            // Temperature records are written to file when the worker was cancelled, which
+            // happens on window closing, or when it ended with an error, which is then shown; a
+            // worker that ends by itself writes nothing.
+            if (e.Error != null) System.Windows.MessageBox.Show(e.Error.Message);
+            if (e.Cancelled || e.Error != null)
             {
                 var temperatureRecords = _quickTempRecords.TemperatureRecords;
 
@@ -586,6 +587,7 @@ namespace BriteTra
             }
 
             var error = e.Error;
+            if (error != null) System.Windows.MessageBox.Show(error.Message);
         }
     }
 }

@@ -460,7 +460,6 @@ namespace BriteTra
                 Cursor = Cursors.AppStarting;
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    _belreRia.ModbusWrite_ShutdownTime(solderingView, _totalSolderingSetting.ShutdownTime);
                     if (solderingView.IsConnectStatus)
                     {
                         // The cached ShutdownTime is updated only from the result of this call,
@@ -649,7 +648,6 @@ namespace BriteTra
                 Cursor = Cursors.AppStarting;
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    _belreRia.ModbusWrite_HibernateTime(solderingView, _totalSolderingSetting.AutoHibernateTimeUnit, _totalSolderingSetting.HibernateTime);
                     if (solderingView.IsConnectStatus)
                     {
                         // The cached unit and time both update only when this call returns true.
@@ -1332,7 +1330,8 @@ namespace BriteTra
         void textBox_PreviewMouseLeftButtonDown(object sender, MouseButtonEventArgs e)
         {
             var tb = sender as TextBox;
-            if (tb == null)
+            // A box that already has focus takes the click as usual, to place the caret.
+            if (tb == null || tb.IsKeyboardFocusWithin)
                 return;
             // Focus is given explicitly, because handling the event would otherwise keep the
             // TextBox from taking focus on a mouse click.

@@ -288,7 +288,8 @@ namespace BriteTra
         private void TextBox_PreviewMouseLeftButtonDown(object sender, MouseButtonEventArgs e)
         {
             TextBox tb = (sender as TextBox);
-            if (tb == null)
+            // A box that already has focus takes the click as usual, to place the caret.
+            if (tb == null || tb.IsKeyboardFocusWithin)
             {
                 return;
             }

@@ -30,7 +30,7 @@ namespace QuickStore
 
         /// <summary>
         /// Reads Solderings.xml from the working directory; when it is missing, builds defaults in
-        /// memory without saving them.
+        /// memory, in place of what was held, without saving them.
         /// </summary>
         public ICollection<Soldering> ReadSolderings()
         {
@@ -54,6 +54,7 @@ namespace QuickStore
                 byte index;
                 SolderingTs solderingTemp;
                 Category categoryTemp = new Category();
+                _solderings.Clear();
                
                 #endregion
 

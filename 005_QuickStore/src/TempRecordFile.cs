@@ -190,7 +190,8 @@ namespace QuickStore
             }
             catch
             {
-
+                // The second counts as unwritten, so the next call for it tries again.
+                _currentSecondOut = -1;
             }
         }
 
@@ -232,7 +233,8 @@ namespace QuickStore
             }
             catch
             {
-
+                // The second counts as unwritten, so the next call for it tries again.
+                _currentSecondOut = -1;
             }
         }        
 

@@ -20,7 +20,7 @@ namespace QuickModbus.Message
             {
                 throw new ArgumentNullException("responseBytes", "Argument frame cannot be null.");
             }
-            else if (responseBytes.Length != MinFrameSize + responseBytes[3])
+            else if (responseBytes.Length < 4 || responseBytes.Length != MinFrameSize + responseBytes[3])
             {
                 throw new FormatException("Message frame length error.");
             }

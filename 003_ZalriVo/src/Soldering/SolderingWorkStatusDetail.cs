@@ -125,10 +125,9 @@ namespace ZalriVo.Soldering
         }
         private bool _hasError;
         /// <summary>
-        /// The getter recomputes the result on every read by OR-ing nine flags, so a value assigned
-        /// through the setter is overwritten on the next read. No PropertyChanged is raised for
-        /// HasError when a flag changes. EsdAlarmError is not among the OR-ed flags, so a detail
-        /// whose only true flag is EsdAlarmError reads back HasError as false.
+        /// The getter recomputes the result on every read by OR-ing all ten flags, so a value
+        /// assigned through the setter is overwritten on the next read. No PropertyChanged is
+        /// raised for HasError when a flag changes.
         /// </summary>
         public bool HasError
         {
@@ -137,7 +136,7 @@ namespace ZalriVo.Soldering
                 // The non-short-circuit | evaluates every getter, but they have no side effects,
                 // so the result equals what || would give.
                 _hasError = HandleTypeError
-                    | HandleInsertError
+                    | HandleInsertError | EsdAlarmError
                     | SensorOpenCircuitError | SensorShortCircuitError
                     | HeaterOpenCircuitError | HeaterShortCircuitError
                     | IsTempHigherError | IsTempLowerError | IsTempHotProtectError;

@@ -163,8 +163,12 @@ namespace BriteTra.ObjectModel {
         }
 
         private void WatcherRenamed(object sender, RenamedEventArgs e) {
-            // A file renamed from an untracked name is ignored.
-            if (!_entries.ContainsKey(e.OldName)) return;
+            // A file renamed from an untracked name, such as an editor's temporary file saved
+            // under a picture's name, counts as created.
+            if (!_entries.ContainsKey(e.OldName)) {
+                WatcherCreated(sender, e);
+                return;
+            }
 
             SectionEntry entry = _entries[e.OldName];
             _entries.Remove(e.OldName);

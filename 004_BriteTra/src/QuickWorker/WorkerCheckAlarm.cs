@@ -27,7 +27,10 @@ namespace BriteTra.QuickWorker
                 Thread.Sleep(200);
 
                 if (backgroundWorker != null && backgroundWorker.CancellationPending == true)
+                {
+                    mediaPlayer.Dispose();
                     return;
+                }
 
                 //查出温度不同的
                 List<ZalriVo.Soldering.SolderingTs> listSolderingTs = belreRia.Solderings

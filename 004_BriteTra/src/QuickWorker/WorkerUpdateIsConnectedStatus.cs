@@ -103,7 +103,7 @@ namespace BriteTra.QuickWorker
                                 // counter. A successful probe never resets it, so timeouts that
                                 // are not consecutive still add up.
                                 soldering.ConnectLostCount += 1;
-                                if (soldering.ConnectLostCount == 2)
+                                if (soldering.ConnectLostCount >= 2)
                                 {
                                     soldering.IsConnectStatus = false;
                                     soldering.ConnectLostCount = 0;

@@ -76,7 +76,7 @@ namespace BriteTra.QuickWorker
                             // For example, a timeout sets the count to 1 and a second timeout
                             // brings it to 2. Only then does the station drop out and the counter
                             // reset.
-                            if (soldering.ConnectLostCount == 2)
+                            if (soldering.ConnectLostCount >= 2)
                             {
                                 soldering.IsConnectStatus = false;
                                 soldering.ConnectLostCount = 0;

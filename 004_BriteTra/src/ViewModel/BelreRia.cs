@@ -129,13 +129,14 @@ namespace BriteTra.ViewModel
         /// <param name="reportProgress"></param>
         public void Update_IsInUse_SolderingsAll(ReportProgress reportProgress, int minPercent, int maxPercent)
         {
-            // The percentage is derived from each station's SlaveAddress, not from its position in
-            // the loop. With min 10, max 90, eight stations and address 4, it is 10 + (80 * 4) / 8
-            // = 50. Integer division truncates. An empty collection never enters the loop, so the
-            // division by a zero count is never reached.
+            // The percentage is derived from each station's position in the loop. With min 10,
+            // max 90 and eight stations, the fourth is 10 + (80 * 4) / 8 = 50. Integer division
+            // truncates. An empty collection never enters the loop, so the division by a zero
+            // count is never reached.
             int solderingCount = _solderings.Count;
             int percentDivide = maxPercent - minPercent;
             int currentPercent;
+            int position = 0;
 
             foreach (SolderingTs soldering in _solderings)
             {
@@ -143,7 +144,7 @@ namespace BriteTra.ViewModel
                 {
                     // The multiplication happens before the division so that small ranges do not
                     // truncate to zero at every step.
-                    currentPercent = minPercent + (percentDivide * soldering.SlaveAddress) / solderingCount;
+                    currentPercent = minPercent + (percentDivide * ++position) / solderingCount;
                     reportProgress.Invoke(currentPercent);
                 }
 

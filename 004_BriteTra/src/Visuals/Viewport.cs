@@ -75,8 +75,9 @@ namespace BriteTra.Visuals {
 		public Index Index {
 			get { return _index; }
 			// A new index gets a fresh root context and a Changed handler; the handler on a
-			// replaced index is never detached, so it keeps invalidating this control.
+			// replaced index is detached.
 			set {
+				if (_index != null) _index.Changed -= new EventHandler(_index_Changed);
 				_index = value;
 				if (_index != null) { 
 					_index.Context = new ViewportContext(_index);
@@ -113,7 +114,8 @@ namespace BriteTra.Visuals {
 		/// throws.
 		/// </summary>
 		public void NavigateTo(Section target) {
-			scrollBar.Value = target.Context.Location.Y - DisplayPadding + 1;
+			// A section near the end scrolls only as far as the bottom of the content.
+			scrollBar.Value = Math.Min(target.Context.Location.Y - DisplayPadding + 1, scrollBar.Maximum);
 			Invalidate();
 		}
 		protected override void OnPaint(PaintEventArgs e) {
@@ -153,8 +155,12 @@ namespace BriteTra.Visuals {
 				// skipped, so the next invalidate draws again.
 				_device.BeginScene();
 			} catch {
-				// Device lost, so reset and forget about it
-				_device.Reset(new PresentParameters[] { _presentParams });
+				// Device lost, so reset and forget about it; while the device cannot be reset
+				// yet (minimized, screen locked), the reset is tried again on the next paint.
+				try {
+					_device.Reset(new PresentParameters[] { _presentParams });
+				} catch {
+				}
 				return;
 			}
 			// Orthographic projection in pixel units, so renderers place quads by pixel size with
@@ -335,6 +341,10 @@ namespace BriteTra.Visuals {
 				if (components != null) {
 					components.Dispose();
 				}
+				if (_indexRenderer != null) _indexRenderer.Dispose();
+				if (_sectionRenderer != null) _sectionRenderer.Dispose();
+				if (_sectionEntryRenderer != null) _sectionEntryRenderer.Dispose();
+				if (_device != null) _device.Dispose();
 			}
 			base.Dispose( disposing );
 		}
