@@ -83,6 +83,26 @@ public class BrowserTests {
     }
 
     [Fact]
+    public void TheScrollBarReachesTheBottomOfTheLastFolder() {
+        string root = Path.Combine(Path.GetTempPath(), "browser-" + Guid.NewGuid().ToString("N"));
+        for (int i = 0; i < 8; i++) Picture(Directory.CreateDirectory(Path.Combine(root, "f" + i)).FullName, "p.png", 100);
+        try {
+            using (BriteTra.Display display = new BriteTra.Display(root)) {
+                display.Show();
+                var viewport = (BriteTra.Visuals.Viewport)display.Controls[0];
+                for (int i = 0; i < 10; i++) { viewport.Invalidate(); Application.DoEvents(); Thread.Sleep(50); }
+                VScrollBar bar = viewport.Controls.OfType<VScrollBar>().Single();
+                Control canvas = viewport.Controls.Cast<Control>().Single(c => c != bar);
+                Section last = viewport.Index.Sections.Last();
+                // The largest value a user can scroll to shows the canvas down to the last folder's end.
+                Assert.True(bar.Maximum - bar.LargeChange + 1 + canvas.Height >= last.Context.Location.Y + last.Context.Size.Height);
+            }
+        } finally {
+            Directory.Delete(root, true);
+        }
+    }
+
+    [Fact]
     public void RegisterWritesTheFolderVerbAndUnregisterRemovesIt() {
         var main = typeof(BriteTra.Display).Assembly.EntryPoint;
         main.Invoke(null, new object[] { new[] { "/r" } });

@@ -115,7 +115,7 @@ namespace BriteTra.Visuals {
 		/// </summary>
 		public void NavigateTo(Section target) {
 			// A section near the end scrolls only as far as the bottom of the content.
-			scrollBar.Value = Math.Min(target.Context.Location.Y - DisplayPadding + 1, scrollBar.Maximum);
+			scrollBar.Value = Math.Min(target.Context.Location.Y - DisplayPadding + 1, scrollBar.Maximum - scrollBar.LargeChange + 1);
 			Invalidate();
 		}
 		protected override void OnPaint(PaintEventArgs e) {
@@ -221,9 +221,10 @@ namespace BriteTra.Visuals {
 				}
 
 				// Converts total content height into the largest scroll value: content taller than
-				// the viewport by N pixels gives a maximum of N.
+				// the viewport by N pixels gives a maximum of N plus a page (three thumbnails, the
+				// LargeChange) less one, as the scroll bar reaches only Maximum - LargeChange + 1.
 				top -= _device.Viewport.Height;
-				top += DisplayPadding;
+				top += DisplayPadding + _thumbnailSize * 3 - 1;
 
 				// Update scroll bar 
 				if (scrollBar.Maximum != top - DisplayPadding)
@@ -283,8 +284,8 @@ namespace BriteTra.Visuals {
 			Int32 preferredMove = (e.Delta * SystemInformation.MouseWheelScrollLines / 120) * (this.ThumbnailSize / 2);
 			if ((scrollBar.Value - preferredMove) < 0)
 				scrollBar.Value = 0;
-			else if ((scrollBar.Value - preferredMove) > scrollBar.Maximum)
-				scrollBar.Value = scrollBar.Maximum;
+			else if ((scrollBar.Value - preferredMove) > scrollBar.Maximum - scrollBar.LargeChange + 1)
+				scrollBar.Value = scrollBar.Maximum - scrollBar.LargeChange + 1;
 			else
 				scrollBar.Value -= preferredMove;
 			// Raises the same invalidate and Navigated path as a scroll bar drag; the event

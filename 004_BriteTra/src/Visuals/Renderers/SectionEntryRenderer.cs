@@ -50,7 +50,9 @@ namespace BriteTra.Visuals.Renderers {
 			stream.Write(rawVerts);
 			_vb.Unlock();
 
-			// Load the block image
+			// Load the block image, releasing the one of the previous reset
+			if (_block != null)
+				_block.Dispose();
 			_block = Texture.FromBitmap(Device, Resources.Block, Usage.AutoGenerateMipMap, Pool.Managed);
 		}
 		public override void Layout(ViewportState state, IViewportItem item) {

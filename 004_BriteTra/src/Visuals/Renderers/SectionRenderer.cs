@@ -59,6 +59,9 @@ namespace BriteTra.Visuals.Renderers {
             stream.Write(backQuad);
             _vb.Unlock();
 
+            // The fonts of the previous reset are released before new ones replace them.
+            if (_fontName != null) _fontName.Dispose();
+            if (_fontInfo != null) _fontInfo.Dispose();
             FontDescription desc = new FontDescription();
             desc.FaceName = "Arial";
             // The name text starts 4 px down and the info text 27 px down, so 27 + 15 = 42 stays
