@@ -60,8 +60,17 @@ Public Class PictureManagerTests
     End Sub
 
     <Fact>
-    Public Sub AGifKeepsAnimatingAfterTheTargetSizeChanges()
+    Public Sub GifsOpenStillOrAnimatedAndKeepAnimatingAfterAResize()
         Dim Dir = MakeFolder()
+        Using B As New Bitmap(30, 20)
+            B.Save(Path.Combine(Dir, "d.gif"), Imaging.ImageFormat.Gif)
+        End Using
+        IOHelper.Initialize(Path.Combine(Dir, "d.gif"))
+        Dim Still As New PictureManager
+        Still.Initialize(400, 400)
+        Assert.Equal(30, Still.Pic.Width)
+        Still.Dispose()
+
         ' Two 4x4 frames, red and blue, a tenth of a second each.
         File.WriteAllBytes(Path.Combine(Dir, "c.gif"), Convert.FromBase64String("R0lGODlhBAAEAPAAAP8AAAAAACH5BAAKAAAAIf8LTkVUU0NBUEUyLjADAQAAACwAAAAABAAEAAACBISPCQUAIfkEAAoAAAAsAAAAAAQABACAAAD/AAAAAgSEjwkFADs="))
         IOHelper.Initialize(Path.Combine(Dir, "c.gif"))

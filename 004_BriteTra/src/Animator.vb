@@ -39,6 +39,12 @@ Public Class Animator
         Dim I, I4 As Integer
         Dim val As Byte()
         Img = NewImg
+        ' Mono's GDI+ lists a still GIF under pages, not time: one frame that never changes.
+        If Array.IndexOf(NewImg.FrameDimensionsList, Imaging.FrameDimension.Time.Guid) < 0 Then
+            FrameCount = 1
+            FrameDelays = {Integer.MaxValue}
+            Return
+        End If
         FrameCount = NewImg.GetFrameCount( _
             Imaging.FrameDimension.Time)
         ReDim FrameDelays(FrameCount - 1)
