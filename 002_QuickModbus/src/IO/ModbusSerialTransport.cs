@@ -56,7 +56,6 @@ namespace QuickModbus.IO
             // two CRC bytes.
             byte[] readBuffer = new byte[7];
             int offset;
-            string message1;
 
             lock (_syncLock)
             {
@@ -75,8 +74,7 @@ namespace QuickModbus.IO
                 // request.
                 if (!CheckCrc(readBuffer))
                 {
-                    message1 = "CRC Check Failed。";
-                    throw new IOException(message1);
+                    throw new IOException("CRC Check Failed。");
                 }                
             }
             
@@ -216,7 +214,7 @@ namespace QuickModbus.IO
                 lock (_syncLock)
                 {
                     // Response_SlaveSolderingSend格式為4個Bytes
-                    responseBytes = Read((byte)(ResponseStartLength));
+                    responseBytes = Read(ResponseStartLength);
                 }
 
                 // Initialize checks the 0xFF lead byte and the CRC over the first two bytes.
@@ -306,8 +304,7 @@ namespace QuickModbus.IO
             // bytes, giving an 8-byte frame.
             byte[] header = Read(ResponseStartLength);                       
             byte[] response = Read(header[ResponseStartLength - 1] + 2);
-            byte[] retVal = header.Concat(response).ToArray();
-            return retVal;
+            return header.Concat(response).ToArray();
         }
 
         internal byte[] Read(int count)

@@ -4,8 +4,6 @@
  */
 using QuickLibrary.Utility;
 using System.Collections.Generic;
-using Unme.Common;
-using System.Linq;
 
 namespace QuickModbus.Message
 {
@@ -21,9 +19,7 @@ namespace QuickModbus.Message
 
         public List<byte> CreateFrame()
         {
-            List<byte> frameBytes;
-
-            frameBytes = new List<byte>();
+            List<byte> frameBytes = new List<byte>();
             frameBytes.Add(SlaveAddress);
             frameBytes.Add(FunctionCode);
             frameBytes.Add(StartAddress);

@@ -25,9 +25,7 @@ namespace QuickModbus.Message
 
         public List<byte> CreateFrame()
         {
-            List<byte> frameBytes;
-
-            frameBytes = new List<byte>();
+            List<byte> frameBytes = new List<byte>();
             frameBytes.Add(SlaveAddress);
             frameBytes.Add(FunctionCode);
             frameBytes.Add(FunctionCode2);

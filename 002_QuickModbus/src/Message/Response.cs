@@ -30,9 +30,7 @@ namespace QuickModbus.Message
             StartAddress = responseBytes[2];
             DataLength = responseBytes[3];
 
-            Data = (from inputRegister in SequenceUtility.Slice(responseBytes, 4, DataLength)
-                    select inputRegister)
-                        .ToArray();
+            Data = responseBytes.Slice(4, DataLength).ToArray();
             Frame = CreateFrame();
 
             if (BitConverter.ToUInt16(responseBytes, responseBytes.Length - 2) !=

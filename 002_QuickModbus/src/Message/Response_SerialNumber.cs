@@ -25,7 +25,7 @@ namespace QuickModbus.Message
         {
             if (responseBytes == null)
             {
-                throw new ArgumentNullException("frame", "Argument frame cannot be null.");
+                throw new ArgumentNullException("responseBytes", "Argument frame cannot be null.");
             }
             else if (responseBytes.Length != 30)
             {
@@ -37,9 +37,7 @@ namespace QuickModbus.Message
             FunctionCode2 = responseBytes[2];
             FunctionCode3 = responseBytes[3];
 
-            Data = (from inputRegister in SequenceUtility.Slice(responseBytes, 4, 24)
-                    select inputRegister)
-                        .ToArray();
+            Data = responseBytes.Slice(4, 24).ToArray();
             Frame = CreateFrame();
 
             if (BitConverter.ToUInt16(responseBytes, responseBytes.Length - 2) !=

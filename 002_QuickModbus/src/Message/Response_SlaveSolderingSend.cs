@@ -29,7 +29,7 @@ namespace QuickModbus.Message
         {
             if (responseBytes == null)
             {
-                throw new ArgumentNullException("frame", "Argument frame cannot be null.");
+                throw new ArgumentNullException("responseBytes", "Argument frame cannot be null.");
             }
             else if (responseBytes.Length != 4)
             {
@@ -45,7 +45,7 @@ namespace QuickModbus.Message
             
             // The CRC is computed over only the lead byte and the address byte, then compared with
             // the last two bytes as a 16-bit value.
-            Crc = QuickCrc.CalculateCrc(SequenceUtility.Slice(responseBytes, 0, 2).ToArray());
+            Crc = QuickCrc.CalculateCrc(responseBytes.Slice(0, 2).ToArray());
 
             if (BitConverter.ToUInt16(responseBytes, responseBytes.Length - 2) !=
                 BitConverter.ToUInt16(Crc, 0))

@@ -194,8 +194,7 @@ namespace QuickModbus.Soldering
             byte[] buffer = ReadRegisters(slaveAddress, startAddress, dataLength);
             // BitConverter reads buffer[0] and buffer[1] in host byte order, low byte first on a
             // little-endian machine. For example, the bytes 0x2C 0x01 give 300.
-            Int16 value = BitConverter.ToInt16(buffer, 0);
-            return value;
+            return BitConverter.ToInt16(buffer, 0);
         }
 
         /// <summary>
@@ -209,8 +208,7 @@ namespace QuickModbus.Soldering
             byte dataLength = 2;
             byte[] buffer = ReadRegisters(slaveAddress, startAddress, dataLength);
             // The setting temperature sits at 6–7, right after the current temperature at 4–5.
-            Int16 value = BitConverter.ToInt16(buffer, 0);
-            return value;
+            return BitConverter.ToInt16(buffer, 0);
         }
 
         /// <summary>
@@ -228,8 +226,7 @@ namespace QuickModbus.Soldering
             byte[] buffer = WriteRegisters(slaveAddress, startAddress, dataLength, data);
             // The result is the value the device echoes back, not the argument, so callers get
             // what the device reported.
-            Int16 value = BitConverter.ToInt16(buffer, 0);
-            return value;
+            return BitConverter.ToInt16(buffer, 0);
         }
 
         /// <summary>
@@ -243,8 +240,7 @@ namespace QuickModbus.Soldering
             byte dataLength = 4;
             byte[] buffer = ReadRegisters(slaveAddress, startAddress, dataLength);
             // The four bytes at 8–11 form one Int32, again in host byte order.
-            Int32 value = BitConverter.ToInt32(buffer, 0);
-            return value;
+            return BitConverter.ToInt32(buffer, 0);
         }
 
 
@@ -260,8 +256,7 @@ namespace QuickModbus.Soldering
             // GetBytes of an Int32 gives four bytes, which matches dataLength 4.
             byte[] data = BitConverter.GetBytes(password);
             byte[] buffer = WriteRegisters(slaveAddress, startAddress, dataLength, data);
-            Int32 value = BitConverter.ToInt32(buffer, 0);
-            return value;
+            return BitConverter.ToInt32(buffer, 0);
         }
 
         /// <summary>
@@ -429,8 +424,7 @@ namespace QuickModbus.Soldering
             byte startAddress = 17;
             byte dataLength = 2;
             byte[] buffer = ReadRegisters(slaveAddress, startAddress, dataLength);
-            Int16 value = BitConverter.ToInt16(buffer, 0);
-            return value;
+            return BitConverter.ToInt16(buffer, 0);
         }
 
         /// <summary>
@@ -444,8 +438,7 @@ namespace QuickModbus.Soldering
             byte dataLength = 2;
             byte[] data = BitConverter.GetBytes(value);
             byte[] buffer = WriteRegisters(slaveAddress, startAddress, dataLength, data);
-            Int16 returnValue = BitConverter.ToInt16(buffer, 0);
-            return returnValue;
+            return BitConverter.ToInt16(buffer, 0);
         }
 
         /// <summary>
@@ -458,8 +451,7 @@ namespace QuickModbus.Soldering
             byte startAddress = 19;
             byte dataLength = 2;
             byte[] buffer = ReadRegisters(slaveAddress, startAddress, dataLength);
-            Int16 value = BitConverter.ToInt16(buffer, 0);
-            return value;
+            return BitConverter.ToInt16(buffer, 0);
         }
 
         /// <summary>
@@ -473,8 +465,7 @@ namespace QuickModbus.Soldering
             byte dataLength = 2;
             byte[] data = BitConverter.GetBytes(value);
             byte[] buffer = WriteRegisters(slaveAddress, startAddress, dataLength, data);
-            Int16 returnValue = BitConverter.ToInt16(buffer, 0);
-            return returnValue;
+            return BitConverter.ToInt16(buffer, 0);
         }
 
         /// <summary>
@@ -487,8 +478,7 @@ namespace QuickModbus.Soldering
             byte startAddress = 21;
             byte dataLength = 2;
             byte[] buffer = ReadRegisters(slaveAddress, startAddress, dataLength);
-            Int16 value = BitConverter.ToInt16(buffer, 0);
-            return value;
+            return BitConverter.ToInt16(buffer, 0);
         }
 
         /// <summary>
@@ -502,8 +492,7 @@ namespace QuickModbus.Soldering
             byte dataLength = 2;
             byte[] data = BitConverter.GetBytes(value);
             byte[] buffer = WriteRegisters(slaveAddress, startAddress, dataLength, data);
-            Int16 returnValue = BitConverter.ToInt16(buffer, 0);
-            return returnValue;
+            return BitConverter.ToInt16(buffer, 0);
         }
 
 
