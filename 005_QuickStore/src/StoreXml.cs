@@ -38,10 +38,10 @@ namespace QuickStore
             {
                 using (FileStream fStream = File.OpenRead("Solderings.xml"))
                 {
-                    XmlSerializer xmlFomatter = new XmlSerializer(typeof(ObservableCollection<Soldering>));
+                    XmlSerializer xmlFormatter = new XmlSerializer(typeof(ObservableCollection<Soldering>));
                     // A root of another type turns into null through the cast and is returned as
                     // null.
-                    _solderings = xmlFomatter.Deserialize(fStream) as ObservableCollection<Soldering>;
+                    _solderings = xmlFormatter.Deserialize(fStream) as ObservableCollection<Soldering>;
                 }
             }
             else
@@ -125,8 +125,8 @@ namespace QuickStore
             // FileMode.Create truncates, so a save always replaces the whole file.
             using (FileStream fStream = File.Open("Solderings.xml", FileMode.Create))
             {
-                XmlSerializer xmlFomatter = new XmlSerializer(typeof(ObservableCollection<Soldering>));
-                xmlFomatter.Serialize(fStream, _solderings);
+                XmlSerializer xmlFormatter = new XmlSerializer(typeof(ObservableCollection<Soldering>));
+                xmlFormatter.Serialize(fStream, _solderings);
             }
         }
 
@@ -148,7 +148,7 @@ namespace QuickStore
         public Soldering ReadSoldering()
         {
             //Read
-            XmlSerializer xmlFomatterLoad;
+            XmlSerializer xmlFormatterLoad;
             SolderingWorkStatusDetail solderingWorkStatus;
             Category categoryTemp = new Category();
             SolderingTs solderingTemp;
@@ -160,8 +160,8 @@ namespace QuickStore
             {
                 using (FileStream fStream = File.OpenRead("Soldering.xml"))
                 {
-                    xmlFomatterLoad = new XmlSerializer(typeof(Soldering));
-                    soldering = xmlFomatterLoad.Deserialize(fStream) as Soldering;
+                    xmlFormatterLoad = new XmlSerializer(typeof(Soldering));
+                    soldering = xmlFormatterLoad.Deserialize(fStream) as Soldering;
                 }
             }
             else
@@ -192,7 +192,7 @@ namespace QuickStore
                 solderingTemp = new SolderingTs()
                 {
                     ProductId = 1,
-                    SlaveAddress = (byte)(1),
+                    SlaveAddress = 1,
 
                     IsConnectStatus = false,
                     HasError = false,

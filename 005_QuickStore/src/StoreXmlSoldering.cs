@@ -23,7 +23,7 @@ namespace QuickStore
             _soldering = null;
             // The file sits next to the executing assembly, not in the working directory.
             String directory = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location);
-            FileName = Path.Combine(directory, String.Format("2.xml"));
+            FileName = Path.Combine(directory, "2.xml");
         }
 
         /// <summary>
@@ -39,8 +39,8 @@ namespace QuickStore
                 {
                     using (FileStream fStream = File.OpenRead(FileName))
                     {
-                        XmlSerializer xmlFomatter = new XmlSerializer(typeof(Soldering));
-                        _soldering = xmlFomatter.Deserialize(fStream) as Soldering;
+                        XmlSerializer xmlFormatter = new XmlSerializer(typeof(Soldering));
+                        _soldering = xmlFormatter.Deserialize(fStream) as Soldering;
                     }
                 }
                 else
@@ -63,8 +63,8 @@ namespace QuickStore
             // Serializes as the base type Soldering, the same type Create reads back.
             using (FileStream fStream = File.Open(FileName, FileMode.Create))
             {
-                XmlSerializer xmlFomatter = new XmlSerializer(typeof(Soldering));
-                xmlFomatter.Serialize(fStream, _soldering);
+                XmlSerializer xmlFormatter = new XmlSerializer(typeof(Soldering));
+                xmlFormatter.Serialize(fStream, _soldering);
             }
         }
 

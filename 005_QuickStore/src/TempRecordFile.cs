@@ -165,7 +165,7 @@ namespace QuickStore
                 DateTime today = DateTime.Now;
                 DateTime todayZero = new DateTime(today.Year, today.Month, today.Day);
                 // xValue is taken as seconds since today's midnight by the local clock.
-                DateTime sceonds = todayZero.AddSeconds(xValue);
+                DateTime recordTime = todayZero.AddSeconds(xValue);
  
                 //true若档案已存在,新资料会附加在档案结尾处.
                 FileStream sOut = File.Open(fileName, FileMode.Append);
@@ -183,7 +183,7 @@ namespace QuickStore
                 }
 
                 //stream output
-                stream.WriteLineAsync(String.Format("{0} = {1}", sceonds, yValue));
+                stream.WriteLineAsync(String.Format("{0} = {1}", recordTime, yValue));
                 stream.Close();
                 sOut.Close();
 
@@ -211,7 +211,7 @@ namespace QuickStore
             {
                 DateTime today = DateTime.Now;
                 DateTime todayZero = new DateTime(today.Year, today.Month, today.Day);
-                DateTime sceonds = todayZero.AddSeconds(xValue);
+                DateTime recordTime = todayZero.AddSeconds(xValue);
  
                 FileStream sOut = File.Open(fileName, FileMode.Append);  //true若档案已存在,新资料会附加在档案结尾处.
                 StreamWriter stream = new StreamWriter(sOut);
@@ -226,7 +226,7 @@ namespace QuickStore
                     stream.WriteLineAsync("**************************************************************");
                 }
 
-                stream.WriteLineAsync(String.Format("{0}:  {1} = {2}", Convert(soldering), sceonds, yValue));
+                stream.WriteLineAsync(String.Format("{0}:  {1} = {2}", Convert(soldering), recordTime, yValue));
                 stream.Close();
                 sOut.Close();
 

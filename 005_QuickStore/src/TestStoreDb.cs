@@ -18,7 +18,7 @@ namespace QuickStore
             ObservableCollection<Product> testData = new ObservableCollection<Product>();
 
             //add category (range)
-            Category cele = new Category() { CategoryId=1, CategoryName= "Soldering"};
+            Category category = new Category() { CategoryId=1, CategoryName= "Soldering"};
 
             //add product (range)
             Product p1 = new Product
@@ -51,11 +51,11 @@ namespace QuickStore
             ICollection<Product> allProducts = GetProducts();
             // Keeps only products whose HasError is false, so with this sample data both products
             // pass.
-            IEnumerable<Product> flteredProducts = allProducts.Where(product => product.HasError == false);
+            IEnumerable<Product> filteredProducts = allProducts.Where(product => product.HasError == false);
 
             // The filter is run now with ToList, so the returned collection does not re-run it on
             // each read.
-            return new ObservableCollection<Product>(flteredProducts.ToList());
+            return new ObservableCollection<Product>(filteredProducts.ToList());
         }
     }
 }

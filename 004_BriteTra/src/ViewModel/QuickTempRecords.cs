@@ -38,7 +38,7 @@ namespace BriteTra.ViewModel
         public void Load()
         {
             _isStopRecording = _quickGlobalSettingRecordTemp.IsStopRecording;
-            _isUseDefaultDirectory = _quickGlobalSettingRecordTemp.IsUseDafaultDirectory;
+            _isUseDefaultDirectory = _quickGlobalSettingRecordTemp.IsUseDefaultDirectory;
             _selectDirectory = _quickGlobalSettingRecordTemp.RecordTempDirectory;
             _recordTempAxisYMinimum = _quickGlobalSettingRecordTemp.RecordTempAxisYMinimum;
             _recordTempAxisYMaximum = _quickGlobalSettingRecordTemp.RecordTempAxisYMaximum;
@@ -83,7 +83,7 @@ namespace BriteTra.ViewModel
         public void SaveToSetting()
         {
             _quickGlobalSettingRecordTemp.IsStopRecording = _isStopRecording;
-            _quickGlobalSettingRecordTemp.IsUseDafaultDirectory = _isUseDefaultDirectory;
+            _quickGlobalSettingRecordTemp.IsUseDefaultDirectory = _isUseDefaultDirectory;
             _quickGlobalSettingRecordTemp.RecordTempDirectory = _selectDirectory;
             _quickGlobalSettingRecordTemp.RecordTempAxisYMinimum = _recordTempAxisYMinimum;
             _quickGlobalSettingRecordTemp.RecordTempAxisYMaximum = _recordTempAxisYMaximum;

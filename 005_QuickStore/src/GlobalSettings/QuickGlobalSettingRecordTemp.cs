@@ -18,7 +18,7 @@ namespace QuickStore.GlobalSettings
             }
         }
 
-        public bool IsUseDafaultDirectory
+        public bool IsUseDefaultDirectory
         {
             get { return Properties.Settings.Default.RecordTempIsUseDafaultDirectory; }
             set

@@ -31,7 +31,7 @@ namespace QuickStore.Model
             using (var context = new QuickContextSoldering())
             {
                 // Returns every station of every category, in use or not.
-                var solderings = context.Solderings.Include("SolderingWorkStatusDetail").Select(soldering => soldering).ToList();
+                var solderings = context.Solderings.Include("SolderingWorkStatusDetail").ToList();
                 ObservableCollection<SolderingTs> solderingsObservable = new ObservableCollection<SolderingTs>(solderings);
                 return solderingsObservable;
             }
@@ -43,8 +43,8 @@ namespace QuickStore.Model
             {
                 // Returns null when no station has this slave address; the first match wins if
                 // addresses repeat.
-                var solderings = context.Solderings.Include("SolderingWorkStatusDetail").Where(soldering => soldering.SlaveAddress == slaveAddress).FirstOrDefault();
-                return solderings;
+                var soldering = context.Solderings.Include("SolderingWorkStatusDetail").Where(s => s.SlaveAddress == slaveAddress).FirstOrDefault();
+                return soldering;
             }
         }
 

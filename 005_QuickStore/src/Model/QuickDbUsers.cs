@@ -16,10 +16,10 @@ namespace QuickStore.Model
         {
             using (var context = new QuickContextSoldering())
             {
-                var list = context.UserLogins.Select(userLogin => userLogin).ToList();
-                ObservableCollection<UserLogin> Logins = new ObservableCollection<UserLogin>(list);
+                var list = context.UserLogins.ToList();
+                ObservableCollection<UserLogin> logins = new ObservableCollection<UserLogin>(list);
 
-                return Logins;
+                return logins;
             }
         }
 

@@ -21,7 +21,7 @@ namespace QuickStore.Model
         private QuickGlobalSettingRunWindow _quickGlobalSettingRunWindow;
         private QuickGlobalSettingRecordTemp _quickGlobalSettingRecordTemp;
       
-        //XML
+        //Database
         private QuickDbSolderings _quickDbSolderings;
         /// <summary>
         /// XML-backed stores for users and for the settings applied to all stations.
