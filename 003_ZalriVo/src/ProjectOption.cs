@@ -28,19 +28,19 @@ namespace ZalriVo
         /// </summary>
         public bool IsDataGridShowCategoryName { get; set; }
         public bool IsDataGridShowProductName { get; set; }
-        public bool IsDataGridShowDiscription { get; set; }
+        public bool IsDataGridShowDescription { get; set; }
         public bool IsDataGridShowSlaveAddress { get; set; }
         public bool IsDataGridShowWorkStatus { get; set; }
         public bool IsDataGridShowCurrentTemperature { get; set; }
         public bool IsDataGridShowIsFahrenheit { get; set; }
         public bool IsDataGridShowSettingTemperature { get; set; }
-        public bool IsDataGridShowUpAlarmTemperatue { get; set; }
+        public bool IsDataGridShowUpAlarmTemperature { get; set; }
         public bool IsDataGridShowDownAlarmTemperature { get; set; }
         public bool IsDataGridShowChannelUnit { get; set; }
         public bool IsDataGridShowSingleSolderingOptions { get; set; }
         public bool IsDataGridShowSingleHistoryChart { get; set; }
         public bool IsDataGridShowSingleRealChart { get; set; }
         public bool IsShowSolderingPasswordWindow { get; set; }
-        public bool IsShowSolderingTemperatueCalibrationWindow { get; set; }
+        public bool IsShowSolderingTemperatureCalibrationWindow { get; set; }
     }
 }

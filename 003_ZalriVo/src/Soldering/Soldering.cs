@@ -197,8 +197,7 @@ namespace ZalriVo.Soldering
             // which gives exactly 8 bits.
             Byte[] data = new Byte[] { statusByte2 };
             var bitArray = new BitArray(data);
-            bool scanLost = bitArray[0];
-            return scanLost;
+            return bitArray[0];
         }
         /// <summary>
         /// Mirrors PowerOn on bit 1 of the same status byte. The two setters touch different bits,
@@ -244,8 +243,7 @@ namespace ZalriVo.Soldering
             Byte[] data = new Byte[] { statusByte2 };
             var bitArray = new BitArray(data);
             // Index 1 is the second-lowest bit, so 0x02 or 0x03 give true and 0x01 gives false.
-            bool scanLost = bitArray[1];
-            return scanLost;
+            return bitArray[1];
         }
         public SolderingWorkStatusDetail SolderingWorkStatusDetail
         {

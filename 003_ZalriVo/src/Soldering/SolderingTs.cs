@@ -63,9 +63,9 @@ namespace ZalriVo.Soldering
             {
                 this._forceShutdown = value;
                 if (this._forceShutdown)
-                    this._statusByte0 |= (0x80);
+                    this._statusByte0 |= 0x80;
                 else
-                    this._statusByte0 &= (0x7F);
+                    this._statusByte0 &= 0x7F;
                 OnPropertyChanged("ForceShutdown");
             }
         }
@@ -79,9 +79,9 @@ namespace ZalriVo.Soldering
             {
                 this._upAlarmTempEnable = value;
                 if (this._upAlarmTempEnable)
-                    this._statusByte1 |= (0x01);
+                    this._statusByte1 |= 0x01;
                 else
-                    this._statusByte1 &= (0xFE);
+                    this._statusByte1 &= 0xFE;
                 OnPropertyChanged("UpAlarmTempEnable");
             }
         }
@@ -92,13 +92,13 @@ namespace ZalriVo.Soldering
             // Works on a local copy, so neither _statusByte1 nor the property changes and no
             // notification fires. With a stored 0x84, value true returns 0x85 and false returns
             // 0x84.
-            byte tmpStatusByte1 = this._statusByte1;
+            byte statusByte1 = this._statusByte1;
             if (value)
-                tmpStatusByte1 |= (0x01);
+                statusByte1 |= 0x01;
             else
-                tmpStatusByte1 &= (0xFE);
+                statusByte1 &= 0xFE;
 
-            return tmpStatusByte1;
+            return statusByte1;
         }
 
         // 상한 온도 설정
@@ -107,11 +107,8 @@ namespace ZalriVo.Soldering
         {
             // BitArray numbers bits from the least significant end, so index 0 is the 0x01 bit
             // that the setter writes. Only the argument is read; nothing on the instance changes.
-            byte[] temp = { statusByte1 };
-            BitArray data = new BitArray(temp);
-            bool a = data[0];
-
-            return a;
+            BitArray data = new BitArray(new[] { statusByte1 });
+            return data[0];
         }
         #endregion
 
@@ -123,9 +120,9 @@ namespace ZalriVo.Soldering
                 // Bit 1 of status byte 1: mask 0x02 sets it and 0xFD clears it.
                 this._downAlarmTempEnable = value;
                 if (this._downAlarmTempEnable)
-                    this._statusByte1 |= (0x02);
+                    this._statusByte1 |= 0x02;
                 else
-                    this._statusByte1 &= (0xFD);
+                    this._statusByte1 &= 0xFD;
                 OnPropertyChanged("DownAlarmTempEnable");
             }
         }
@@ -135,25 +132,22 @@ namespace ZalriVo.Soldering
         {
             // Same copy-and-patch as for the upper alarm, on mask 0x02; a stored 0x01 with true
             // gives 0x03.
-            byte tmpStatusByte1 = this._statusByte1;
+            byte statusByte1 = this._statusByte1;
             if (value)
-                tmpStatusByte1 |= (0x02);
+                statusByte1 |= 0x02;
             else
-                tmpStatusByte1 &= (0xFD);
+                statusByte1 &= 0xFD;
 
-            return tmpStatusByte1;
+            return statusByte1;
         }
 
         // 하한 온도 설정
         #region DownAlarmTempEnable_Parse
         public bool StatusByte1_Parse_DownAlarmTempEnable(byte statusByte1)
         {
-            byte[] temp = { statusByte1 };
-            BitArray data = new BitArray(temp);
+            BitArray data = new BitArray(new[] { statusByte1 });
             // Index 1 is the 0x02 bit.
-            bool a = data[1];
-
-            return a;
+            return data[1];
         }
         #endregion
 
@@ -168,9 +162,9 @@ namespace ZalriVo.Soldering
             {
                 this._isFahrenheit = value;
                 if (this._isFahrenheit)
-                    this._statusByte1 |= (0x04);
+                    this._statusByte1 |= 0x04;
                 else
-                    this._statusByte1 &= (0xFB);
+                    this._statusByte1 &= 0xFB;
                 OnPropertyChanged("IsFahrenheit");
             }
         }
@@ -179,24 +173,21 @@ namespace ZalriVo.Soldering
         public byte Get_StatusByte1_IsFahrenheit(bool isFahrenheit)
         {
             // A stored 0x00 with true gives 0x04; all other bits carry over unchanged.
-            byte tmpStatusByte1 = this._statusByte1;
+            byte statusByte1 = this._statusByte1;
             if (isFahrenheit)
-                tmpStatusByte1 |= (0x04);
+                statusByte1 |= 0x04;
             else
-                tmpStatusByte1 &= (0xFB);
+                statusByte1 &= 0xFB;
 
-            return tmpStatusByte1;
+            return statusByte1;
         }
 
         // 화씨 섭씨 설정
         #region IsFahrenheit_Parse
         public bool StatusByte1_Parse_IsFahrenheit(byte statusByte1)
         {
-            byte[] temp = { statusByte1 };
-            BitArray data = new BitArray(temp);
-            bool a = data[2];
-
-            return a;
+            BitArray data = new BitArray(new[] { statusByte1 });
+            return data[2];
         }
         #endregion
 
@@ -208,9 +199,9 @@ namespace ZalriVo.Soldering
                 // ESD check is bit 3: mask 0x08 sets it and 0xF7 clears it.
                 this._esdCheckEnable = value;
                 if (this._esdCheckEnable)
-                    this._statusByte1 |= (0x08);
+                    this._statusByte1 |= 0x08;
                 else
-                    this._statusByte1 &= (0xF7);
+                    this._statusByte1 &= 0xF7;
                 OnPropertyChanged("ESDCheckEnable");
             }
         }
@@ -218,24 +209,21 @@ namespace ZalriVo.Soldering
         // ESD 설정을 변경할때 먼저 4번비트 값을 가져오기위해 호출함
         public byte Get_StatusByte1_ESDCheckEnable(bool value)
         {
-            byte tmpStatusByte1 = this._statusByte1;
+            byte statusByte1 = this._statusByte1;
             if (value)
-                tmpStatusByte1 |= (0x08);
+                statusByte1 |= 0x08;
             else
-                tmpStatusByte1 &= (0xF7);
+                statusByte1 &= 0xF7;
 
-            return tmpStatusByte1;
+            return statusByte1;
         }
 
         // ESD 설정
         #region ESDCheckEnable_Parse
         public bool StatusByte1_Parse_ESDCheckEnable(byte statusByte1)
         {
-            byte[] temp = { statusByte1 };
-            BitArray data = new BitArray(temp);
-            bool a = data[3];
-
-            return a;
+            BitArray data = new BitArray(new[] { statusByte1 });
+            return data[3];
         }
         #endregion
 
@@ -247,9 +235,9 @@ namespace ZalriVo.Soldering
                 // Auto shutdown is bit 4: mask 0x10 sets it and 0xEF clears it.
                 this._autoShutdownEnable = value;
                 if (this._autoShutdownEnable)
-                    this._statusByte1 |= (0x10);
+                    this._statusByte1 |= 0x10;
                 else
-                    this._statusByte1 &= (0xEF);
+                    this._statusByte1 &= 0xEF;
                 OnPropertyChanged("AutoShutdownEnable");
             }
         }
@@ -257,24 +245,21 @@ namespace ZalriVo.Soldering
         // 오토 슈다운 설정을 변경할때 먼저 5번비트 값을 가져오기위해 호출함
         public byte Get_StatusByte1_AutoShutdownEnable(bool value)
         {
-            byte tmpStatusByte1 = this._statusByte1;
+            byte statusByte1 = this._statusByte1;
             if (value)
-                tmpStatusByte1 |= (0x10);
+                statusByte1 |= 0x10;
             else
-                tmpStatusByte1 &= (0xEF);
+                statusByte1 &= 0xEF;
 
-            return tmpStatusByte1;
+            return statusByte1;
         }
 
         // 오토 슈다운 설정
         #region AutoShutdownEnable_Parse
         public bool StatusByte1_Parse_AutoShutdownEnable(byte statusByte1)
         {
-            byte[] temp = { statusByte1 };
-            BitArray data = new BitArray(temp);
-            bool a = data[4];
-
-            return a;
+            BitArray data = new BitArray(new[] { statusByte1 });
+            return data[4];
         }
         #endregion
 
@@ -286,9 +271,9 @@ namespace ZalriVo.Soldering
                 // Hibernate is bit 5: mask 0x20 sets it and 0xDF clears it.
                 this._hibernateEnable = value;
                 if (this._hibernateEnable)
-                    this._statusByte1 |= (0x20);
+                    this._statusByte1 |= 0x20;
                 else
-                    this._statusByte1 &= (0xDF);
+                    this._statusByte1 &= 0xDF;
                 OnPropertyChanged("HibernateEnable");
             }
         }
@@ -296,24 +281,21 @@ namespace ZalriVo.Soldering
         // 하이버네이트 설정을 변경할때 먼저 6번비트 값을 가져오기위해 호출함
         public byte Get_StatusByte1_HibernateEnable(bool value)
         {
-            byte tmpStatusByte1 = this._statusByte1;
+            byte statusByte1 = this._statusByte1;
             if (value)
-                tmpStatusByte1 |= (0x20);
+                statusByte1 |= 0x20;
             else
-                tmpStatusByte1 &= (0xDF);
+                statusByte1 &= 0xDF;
 
-            return tmpStatusByte1;
+            return statusByte1;
         }
 
         // 하이버네이트 설정
         #region HibernateEnable_Parse
         public bool StatusByte1_Parse_HibernateEnable(byte statusByte1)
         {
-            byte[] temp = { statusByte1 };
-            BitArray data = new BitArray(temp);
-            bool a = data[5];
-
-            return a;
+            BitArray data = new BitArray(new[] { statusByte1 });
+            return data[5];
         }
         #endregion
 
@@ -326,9 +308,9 @@ namespace ZalriVo.Soldering
                 // and every mask in this class carries it through unchanged.
                 this._buzzOn = value;
                 if (this._buzzOn)
-                    this._statusByte1 |= (0x80);
+                    this._statusByte1 |= 0x80;
                 else
-                    this._statusByte1 &= (0x7F);
+                    this._statusByte1 &= 0x7F;
                 OnPropertyChanged("BuzzOn");
             }
         }
@@ -336,25 +318,22 @@ namespace ZalriVo.Soldering
         // 부저 설정을 변경할때 먼저 8번비트 값을 가져오기위해 호출함
         public byte Get_StatusByte1_BuzzOn(bool value)
         {
-            byte tmpStatusByte1 = this._statusByte1;
+            byte statusByte1 = this._statusByte1;
             if (value)
-                tmpStatusByte1 |= (0x80);
+                statusByte1 |= 0x80;
             else
-                tmpStatusByte1 &= (0x7F);
+                statusByte1 &= 0x7F;
 
-            return tmpStatusByte1;
+            return statusByte1;
         }
 
         // 부저 설정
         #region BuzzOn_Parse
         public bool StatusByte1_Parse_BuzzOn(byte statusByte1)
         {
-            byte[] temp = { statusByte1 };
-            BitArray data = new BitArray(temp);
+            BitArray data = new BitArray(new[] { statusByte1 });
             // Index 7 is the 0x80 bit, the highest bit of the byte.
-            bool a = data[7];
-
-            return a;
+            return data[7];
         }
         #endregion
 
@@ -442,7 +421,7 @@ namespace ZalriVo.Soldering
             }
             else if (SerialNumber.Contains("TS2300"))
             {
-                ProductName = "TS2300"; ;
+                ProductName = "TS2300";
                 ProductNumber = 2300;
                 Type = TS_Type.TS2300;
                 HasSerialNumber = true;
@@ -478,15 +457,12 @@ namespace ZalriVo.Soldering
             // Status is decoded first, so the switch properties and fault flags are current before
             // any value changes.
             Update_Status(data);
-            byte[] tmpCurrentT = { data[4], data[5] };
             // BitConverter reads in machine byte order; on a little-endian PC, data[4]=0x2C and
             // data[5]=0x01 give 300.
-            CurrentTemperature = BitConverter.ToInt16(tmpCurrentT, 0);
-            byte[] tmpSettingT = { data[6], data[7] };
-            SettingTemperature = BitConverter.ToInt16(tmpSettingT, 0);
-            byte[] tmpPassword = { data[8], data[9], data[10], data[11] };
+            CurrentTemperature = BitConverter.ToInt16(data, 4);
+            SettingTemperature = BitConverter.ToInt16(data, 6);
             // Four bytes form a signed 32-bit value in the same byte order.
-            Password = BitConverter.ToInt32(tmpPassword, 0);
+            Password = BitConverter.ToInt32(data, 8);
             UpAlarmTemperature = data[12];
             DownAlarmTemperature = data[13];
             byte tmpHibernateTime = data[14];
@@ -507,19 +483,14 @@ namespace ZalriVo.Soldering
 
             ShutdownTime = data[15];
             ChannelUnit = (ChannelUnitLevel)data[16];
-            byte[] tmpCH1 = { data[17], data[18] };
-            CH1Temperature = BitConverter.ToInt16(tmpCH1, 0);
-            byte[] tmpCH2 = { data[19], data[20] };
-            CH2Temperature = BitConverter.ToInt16(tmpCH2, 0);
-            byte[] tmpCH3 = { data[21], data[22] };
-            CH3Temperature = BitConverter.ToInt16(tmpCH3, 0);
+            CH1Temperature = BitConverter.ToInt16(data, 17);
+            CH2Temperature = BitConverter.ToInt16(data, 19);
+            CH3Temperature = BitConverter.ToInt16(data, 21);
 
-            int tmpErrorCode = data[25];
             // Calibration status is one byte at offset 32; the calibration value is a signed
             // 16-bit number at 33–34.
             TempCalibrationStatus = data[32];
-            byte[] tmpTempCalibration = { data[33], data[34] };
-            TempCalibration = BitConverter.ToInt16(tmpTempCalibration, 0);
+            TempCalibration = BitConverter.ToInt16(data, 33);
         }
 
         /// <summary>
@@ -530,12 +501,9 @@ namespace ZalriVo.Soldering
         {
             // Peek 때 할 일
             Update_Status(data);
-            byte[] tmpCurrentT = { data[4], data[5] };
-            CurrentTemperature = BitConverter.ToInt16(tmpCurrentT, 0);
-            byte[] tmpSettingT = { data[6], data[7] };
-            SettingTemperature = BitConverter.ToInt16(tmpSettingT, 0);
-            byte[] tmpPassword = { data[8], data[9], data[10], data[11] };
-            Password = BitConverter.ToInt32(tmpPassword, 0);
+            CurrentTemperature = BitConverter.ToInt16(data, 4);
+            SettingTemperature = BitConverter.ToInt16(data, 6);
+            Password = BitConverter.ToInt32(data, 8);
             UpAlarmTemperature = data[12];
             DownAlarmTemperature = data[13];
             byte tmpHibernateTime = data[14];
@@ -554,12 +522,9 @@ namespace ZalriVo.Soldering
 
             ShutdownTime = data[15];
             ChannelUnit = (ChannelUnitLevel)data[16];
-            byte[] tmpCH1 = { data[17], data[18] };
-            CH1Temperature = BitConverter.ToInt16(tmpCH1, 0);
-            byte[] tmpCH2 = { data[19], data[20] };
-            CH2Temperature = BitConverter.ToInt16(tmpCH2, 0);
-            byte[] tmpCH3 = { data[21], data[22] };
-            CH3Temperature = BitConverter.ToInt16(tmpCH3, 0);
+            CH1Temperature = BitConverter.ToInt16(data, 17);
+            CH2Temperature = BitConverter.ToInt16(data, 19);
+            CH3Temperature = BitConverter.ToInt16(data, 21);
         }
 
         /// <summary>
@@ -569,18 +534,13 @@ namespace ZalriVo.Soldering
         /// </summary>
         public void Update_AllTemperature(byte[] data)
         {
-            byte[] tmpCurrentT = { data[0], data[1] };
-            CurrentTemperature = BitConverter.ToInt16(tmpCurrentT, 0);
-            byte[] tmpSettingT = { data[2], data[3] };
-            SettingTemperature = BitConverter.ToInt16(tmpSettingT, 0);
+            CurrentTemperature = BitConverter.ToInt16(data, 0);
+            SettingTemperature = BitConverter.ToInt16(data, 2);
             UpAlarmTemperature = data[8];
             DownAlarmTemperature = data[9];
-            byte[] tmpCH1 = { data[13], data[14] };
-            CH1Temperature = BitConverter.ToInt16(tmpCH1, 0);
-            byte[] tmpCH2 = { data[15], data[16] };
-            CH2Temperature = BitConverter.ToInt16(tmpCH2, 0);
-            byte[] tmpCH3 = { data[17], data[18] };
-            CH3Temperature = BitConverter.ToInt16(tmpCH3, 0);
+            CH1Temperature = BitConverter.ToInt16(data, 13);
+            CH2Temperature = BitConverter.ToInt16(data, 15);
+            CH3Temperature = BitConverter.ToInt16(data, 17);
         }
 
         /// <summary>
@@ -595,14 +555,10 @@ namespace ZalriVo.Soldering
             StatusByte3 = data[3];
 
             // Each byte gets its own BitArray, in which index n is the bit with value 2^n.
-            byte[] temp0 = { data[0] };
-            BitArray bitStatus0 = new BitArray(temp0);
-            byte[] temp1 = { data[1] };
-            BitArray bitStatus1 = new BitArray(temp1);
-            byte[] temp2 = { data[2] };
-            BitArray bitStatus2 = new BitArray(temp2);
-            byte[] temp3 = { data[3] };
-            BitArray bitStatus3 = new BitArray(temp3);
+            BitArray bitStatus0 = new BitArray(new[] { data[0] });
+            BitArray bitStatus1 = new BitArray(new[] { data[1] });
+            BitArray bitStatus2 = new BitArray(new[] { data[2] });
+            BitArray bitStatus3 = new BitArray(new[] { data[3] });
 
             // These setters also rewrite their bits in _statusByte0 and _statusByte1, using the
             // values just decoded from those bytes.
@@ -652,14 +608,10 @@ namespace ZalriVo.Soldering
                 StatusByte2 = data[2];
                 StatusByte3 = data[3];
 
-                byte[] temp0 = { data[0] };
-                BitArray bitStatus0 = new BitArray(temp0);
-                byte[] temp1 = { data[1] };
-                BitArray bitStatus1 = new BitArray(temp1);
-                byte[] temp2 = { data[2] };
-                BitArray bitStatus2 = new BitArray(temp2);
-                byte[] temp3 = { data[3] };
-                BitArray bitStatus3 = new BitArray(temp3);
+                BitArray bitStatus0 = new BitArray(new[] { data[0] });
+                BitArray bitStatus1 = new BitArray(new[] { data[1] });
+                BitArray bitStatus2 = new BitArray(new[] { data[2] });
+                BitArray bitStatus3 = new BitArray(new[] { data[3] });
 
                 ForceShutdown = bitStatus0[7];
                 UpAlarmTempEnable = bitStatus1[0];
@@ -686,12 +638,9 @@ namespace ZalriVo.Soldering
                 HasError = SolderingWorkStatusDetail.HasError;
                 // Update_Status END
 
-                byte[] tmpCurrentT = { data[4], data[5] };
-                CurrentTemperature = BitConverter.ToInt16(tmpCurrentT, 0);
-                byte[] tmpSettingT = { data[6], data[7] };
-                SettingTemperature = BitConverter.ToInt16(tmpSettingT, 0);
-                byte[] tmpPassword = { data[8], data[9], data[10], data[11] };
-                Password = BitConverter.ToInt32(tmpPassword, 0);
+                CurrentTemperature = BitConverter.ToInt16(data, 4);
+                SettingTemperature = BitConverter.ToInt16(data, 6);
+                Password = BitConverter.ToInt32(data, 8);
                 UpAlarmTemperature = data[12];
                 DownAlarmTemperature = data[13];
                 byte tmpHibernateTime = data[14];
@@ -708,12 +657,9 @@ namespace ZalriVo.Soldering
 
                 ShutdownTime = data[15];
                 ChannelUnit = (ChannelUnitLevel)data[16];
-                byte[] tmpCH1 = { data[17], data[18] };
-                CH1Temperature = BitConverter.ToInt16(tmpCH1, 0);
-                byte[] tmpCH2 = { data[19], data[20] };
-                CH2Temperature = BitConverter.ToInt16(tmpCH2, 0);
-                byte[] tmpCH3 = { data[21], data[22] };
-                CH3Temperature = BitConverter.ToInt16(tmpCH3, 0);
+                CH1Temperature = BitConverter.ToInt16(data, 17);
+                CH2Temperature = BitConverter.ToInt16(data, 19);
+                CH3Temperature = BitConverter.ToInt16(data, 21);
             });
         }
     }

@@ -11,8 +11,8 @@ namespace ZalriVo.Soldering
     [Serializable]
     public enum TS2X00_TemperatureRange
     {
-        //In celsius units, the range is: 100 JC to 480?C
-        //In fahrenheit units, the range is: 212?F to 896?F
+        //In celsius units, the range is: 100℃ to 480℃
+        //In fahrenheit units, the range is: 212℉ to 896℉
         MinCentigrade = 100, MaxCentigrade = 480, MinFahrenheit = 212, MaxFahrenheit = 896,
     }
 }

@@ -11,8 +11,8 @@ namespace ZalriVo.Soldering
     [Serializable]
     public enum TSUnknown_TemperatureRange
     {
-        //In celsius units, the range is: 200 JC to 420?C
-        //In fahrenheit units, the range is: 392?F to 788?F
+        //In celsius units, the range is: 200℃ to 420℃
+        //In fahrenheit units, the range is: 392℉ to 788℉
         MinCentigrade = 200, MaxCentigrade = 420, MinFahrenheit = 392, MaxFahrenheit = 788,
     }
 }

@@ -11,8 +11,8 @@ namespace ZalriVo.Soldering
     [Serializable]
     public enum TS_AlarmTemperatureRange
     {
-        //In celsius units, the range is: 2?C to 99?C
-        //In fahrenheit units, the range is: 4?F to 198?F
+        //In celsius units, the range is: 2℃ to 99℃
+        //In fahrenheit units, the range is: 4℉ to 198℉
         MinCentigrade = 2, MaxCentigrade = 99, MinFahrenheit = 4, MaxFahrenheit = 198,
     }
 }
