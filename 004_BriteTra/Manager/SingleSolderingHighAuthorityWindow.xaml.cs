@@ -12,12 +12,12 @@ namespace BriteTra
     /// </summary>
     public partial class SingleSolderingHighAuthorityWindow : Window
     {
-        private BelreRia _belreRia;
+        private QuickSolderings _quickSolderings;
         private SolderingTs _soldering;
 
-        public SingleSolderingHighAuthorityWindow(SolderingTs soldering, BelreRia belreRia, UserLogin currentUserLogin)
+        public SingleSolderingHighAuthorityWindow(SolderingTs soldering, QuickSolderings quickSolderings, UserLogin currentUserLogin)
         {
-            _belreRia = belreRia;
+            _quickSolderings = quickSolderings;
             _soldering = soldering;
             DataContext = _soldering;
             InitializeComponent();
@@ -33,13 +33,13 @@ namespace BriteTra
         private void SingleSolderingHighAuthorityWindow_Closing(object sender, CancelEventArgs e)
         {
             _soldering.IsReceivingWriting = false;
-            _belreRia.SaveToDb_Single(_soldering);
+            _quickSolderings.SaveToDb_Single(_soldering);
         }
 
         private void ButtonTempUnit_Click(object sender, RoutedEventArgs e)
         {
             bool isFahrenheit = bool.Parse((string)((Button)sender).Tag);
-            if (_belreRia.ModbusWrite_IsFahrenheit(_soldering, isFahrenheit))
+            if (_quickSolderings.ModbusWrite_IsFahrenheit(_soldering, isFahrenheit))
             {
                 _soldering.IsFahrenheit = isFahrenheit;
             }
@@ -61,7 +61,7 @@ namespace BriteTra
 
         private void WritePassword(int password)
         {
-            if (_belreRia.ModbusWrite_Password(_soldering, password))
+            if (_quickSolderings.ModbusWrite_Password(_soldering, password))
             {
                 _soldering.Password = password;
             }

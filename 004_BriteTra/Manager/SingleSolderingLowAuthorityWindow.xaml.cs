@@ -13,12 +13,12 @@ namespace BriteTra
     /// </summary>
     public partial class SingleSolderingLowAuthorityWindow : Window
     {
-        private BelreRia _belreRia;
+        private QuickSolderings _quickSolderings;
         private SolderingTs _soldering;
 
-        public SingleSolderingLowAuthorityWindow(SolderingTs soldering, BelreRia belreRia, UserLogin currentUserLogin)
+        public SingleSolderingLowAuthorityWindow(SolderingTs soldering, QuickSolderings quickSolderings, UserLogin currentUserLogin)
         {
-            _belreRia = belreRia;
+            _quickSolderings = quickSolderings;
             _soldering = soldering;
             DataContext = _soldering;
             InitializeComponent();
@@ -33,13 +33,13 @@ namespace BriteTra
         private void SingleSolderingLowAuthorityWindow_Closing(object sender, CancelEventArgs e)
         {
             _soldering.IsReceivingWriting = false;
-            _belreRia.SaveToDb_Single(_soldering);
+            _quickSolderings.SaveToDb_Single(_soldering);
         }
 
         private void ButtonChannel_Click(object sender, RoutedEventArgs e)
         {
             ChannelUnitLevel ch = (ChannelUnitLevel)Enum.Parse(typeof(ChannelUnitLevel), (string)((Button)sender).Tag);
-            if (_belreRia.ModbusWrite_Channel(_soldering, ch))
+            if (_quickSolderings.ModbusWrite_Channel(_soldering, ch))
             {
                 _soldering.ChannelUnit = ch;
             }
@@ -48,7 +48,7 @@ namespace BriteTra
         private void ButtonBuzz_Click(object sender, RoutedEventArgs e)
         {
             bool isOn = bool.Parse((string)((Button)sender).Tag);
-            if (_belreRia.ModbusWrite_BuzzOn(_soldering, isOn))
+            if (_quickSolderings.ModbusWrite_BuzzOn(_soldering, isOn))
             {
                 _soldering.BuzzOn = isOn;
             }

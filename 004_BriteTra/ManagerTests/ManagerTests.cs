@@ -53,7 +53,7 @@ public class ManagerFixture : StationFixture
 
     public SolderingTs Station(byte address, bool isConnected)
     {
-        SolderingTs station = Logic.BelreRia.Solderings.Single(s => s.SlaveAddress == address);
+        SolderingTs station = Logic.QuickSolderings.Solderings.Single(s => s.SlaveAddress == address);
         station.IsInUse = isConnected;
         station.IsConnectStatus = isConnected;
         return station;
@@ -81,37 +81,37 @@ public class ManagerFixture : StationFixture
 public class ManagerTests : IClassFixture<ManagerFixture>
 {
     private readonly ManagerFixture _fixture;
-    private readonly BelreRia _belreRia;
+    private readonly QuickSolderings _quickSolderings;
 
     public ManagerTests(ManagerFixture fixture)
     {
         _fixture = fixture;
-        _belreRia = fixture.Logic.BelreRia;
+        _quickSolderings = fixture.Logic.QuickSolderings;
     }
 
     [Fact]
     public void FindingStationsMarksTheOneThatAnswersAndReadsItsSerialNumber()
     {
         _fixture.Station(1, false);
-        WorkerFindSolderings.DoWork(_belreRia, new BackgroundWorker { WorkerReportsProgress = true });
+        WorkerFindSolderings.DoWork(_quickSolderings, new BackgroundWorker { WorkerReportsProgress = true });
         Assert.True(_fixture.Station(1, true).IsInUse);
-        Assert.Equal(new byte[] { 1 }, _belreRia.Solderings.Where(s => s.IsConnectStatus).Select(s => s.SlaveAddress));
-        Assert.StartsWith("TS1200", _belreRia.Solderings.First().SerialNumber);
+        Assert.Equal(new byte[] { 1 }, _quickSolderings.Solderings.Where(s => s.IsConnectStatus).Select(s => s.SlaveAddress));
+        Assert.StartsWith("TS1200", _quickSolderings.Solderings.First().SerialNumber);
     }
 
     [Fact]
     public void ASettingTemperatureIsWrittenAndReadBack()
     {
         SolderingTs station = _fixture.Station(1, true);
-        Assert.True(_belreRia.ModbusWrite_SettingTemperature(station, 320));
+        Assert.True(_quickSolderings.ModbusWrite_SettingTemperature(station, 320));
         station.SettingTemperature = 0;
-        _belreRia.Update_AllBytes(station);
+        _quickSolderings.Update_AllBytes(station);
         Assert.Equal(320, station.SettingTemperature);
         Assert.False(station.HasError);
         // An ESD alarm alone (status byte 3, bit 0) is a fault.
         station.Update_Status(new byte[] { 0, 0, 0, 1 });
         Assert.True(station.HasError);
-        Assert.False(_belreRia.ModbusWrite_SettingTemperature(_fixture.Station(2, true), 320));
+        Assert.False(_quickSolderings.ModbusWrite_SettingTemperature(_fixture.Station(2, true), 320));
     }
 
     [Fact]
@@ -122,7 +122,7 @@ public class ManagerTests : IClassFixture<ManagerFixture>
         records.EndTimeSeconds = 24 * 60 * 60;
         SolderingTs station = _fixture.Station(1, true);
         _fixture.Station(2, false);
-        _fixture.RunWorkers(2500, worker => WorkerUpdateSolderings.DoWork(_belreRia, worker),
+        _fixture.RunWorkers(2500, worker => WorkerUpdateSolderings.DoWork(_quickSolderings, worker),
                                   worker => WorkerRecordTemp.DoWork(records, worker));
         records.TemperatureRecords[station].WriteFile_FromRecordPoints();
 
@@ -160,10 +160,10 @@ public class ManagerTests : IClassFixture<ManagerFixture>
         SolderingTs station = _fixture.Station(1, true);
         station.SettingTemperature = 300;
         station.TechTemperature = 250;
-        _fixture.RunWorkers(600, worker => WorkerCheckAlarm.DoWork(_belreRia, worker));
+        _fixture.RunWorkers(600, worker => WorkerCheckAlarm.DoWork(_quickSolderings, worker));
         Assert.True(station.IsAlarmTechTemp);
         station.TechTemperature = 300;
-        _fixture.RunWorkers(600, worker => WorkerCheckAlarm.DoWork(_belreRia, worker));
+        _fixture.RunWorkers(600, worker => WorkerCheckAlarm.DoWork(_quickSolderings, worker));
         Assert.False(station.IsAlarmTechTemp);
     }
 
@@ -173,8 +173,8 @@ public class ManagerTests : IClassFixture<ManagerFixture>
         SolderingTs station = _fixture.Station(1, false);
         SolderingTs silent = _fixture.Station(2, true);
         _fixture.Announce();
-        _fixture.RunWorkers(2500, worker => WorkerReceiveReadSlaveAddress.DoWork(_belreRia, worker));
-        _fixture.RunWorkers(2500, worker => WorkerUpdateIsConnectedStatus.DoWork_Check_Disconnection(_belreRia, worker));
+        _fixture.RunWorkers(2500, worker => WorkerReceiveReadSlaveAddress.DoWork(_quickSolderings, worker));
+        _fixture.RunWorkers(2500, worker => WorkerUpdateIsConnectedStatus.DoWork_Check_Disconnection(_quickSolderings, worker));
         Assert.True(station.IsInUse && station.IsConnectStatus);
         Assert.False(silent.IsConnectStatus);
     }

@@ -19,11 +19,11 @@ namespace BriteTra
         /// available.
         /// </summary>
         private readonly BackgroundWorker _backgroundWorkerFindSolderings;
-        private readonly BelreRia _belreRia;
+        private readonly QuickSolderings _quickSolderings;
 
-        public FindSolderingWindow(BelreRia belreRia)
+        public FindSolderingWindow(QuickSolderings quickSolderings)
         {
-            _belreRia = belreRia;
+            _quickSolderings = quickSolderings;
             InitializeComponent();
             Loaded += FindSolderingWindow_Loaded;
             // FindResource must run after InitializeComponent, because the resource dictionary
@@ -46,7 +46,7 @@ namespace BriteTra
         #region BackgroundWorkerFindSolderings
         private void BackgroundWorkerFindSolderings_DoWork(object sender, DoWorkEventArgs e)
         {
-            WorkerFindSolderings.DoWork(_belreRia, _backgroundWorkerFindSolderings);
+            WorkerFindSolderings.DoWork(_quickSolderings, _backgroundWorkerFindSolderings);
         }
 
         private void BackgroundWorkerFindSolderings_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)

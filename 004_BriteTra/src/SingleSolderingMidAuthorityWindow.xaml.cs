@@ -17,7 +17,7 @@ namespace BriteTra
 	/// </summary>
 	public partial class SingleSolderingMidAuthorityWindow : Window
 	{
-		private BelreRia _belreRia;
+		private QuickSolderings _quickSolderings;
 		private SolderingTs _soldering;
 
 		private bool isInitialUpAlarmTemp;
@@ -30,9 +30,9 @@ namespace BriteTra
 		private DispatcherTimer _timerWindowShutdown;
 
 		#region Initialize/Exit
-		public SingleSolderingMidAuthorityWindow(SolderingTs soldering, BelreRia belreRia, UserLogin currentUserLogin)
+		public SingleSolderingMidAuthorityWindow(SolderingTs soldering, QuickSolderings quickSolderings, UserLogin currentUserLogin)
 		{
-			_belreRia = belreRia;
+			_quickSolderings = quickSolderings;
 			_soldering = soldering;
 			DataContext = _soldering;
 
@@ -110,7 +110,7 @@ namespace BriteTra
 			// as no longer writing.
 			_timerWindowShutdown.Stop();
 			_soldering.IsReceivingWriting = false;
-            _belreRia.SaveToDb_Single(_soldering);
+            _quickSolderings.SaveToDb_Single(_soldering);
 		}
 		#endregion
 
@@ -260,7 +260,7 @@ namespace BriteTra
 				{
 					// 1. 強制停機
 					_soldering.ForceShutdown = true;
-					_belreRia.ModbusWrite_ForceShutdown(_soldering);
+					_quickSolderings.ModbusWrite_ForceShutdown(_soldering);
 				}
 				catch (Exception)
 				{
@@ -290,7 +290,7 @@ namespace BriteTra
 				{
 					// The model changes only after the device reports success. If the write fails,
 					// the radio button stays checked while UpAlarmTempEnable keeps its old value.
-					bool result = _belreRia.ModbusWrite_UpAlarmTempEnable(_soldering, true);
+					bool result = _quickSolderings.ModbusWrite_UpAlarmTempEnable(_soldering, true);
 					if (result == true)
 						_soldering.UpAlarmTempEnable = true;
 				}
@@ -308,7 +308,7 @@ namespace BriteTra
 				// 避免未連線的狀態亦可以修改控制元件
 				if (_soldering.IsConnectStatus)
 				{
-					bool result = _belreRia.ModbusWrite_UpAlarmTempEnable(_soldering, false);
+					bool result = _quickSolderings.ModbusWrite_UpAlarmTempEnable(_soldering, false);
 					if (result == true) _soldering.UpAlarmTempEnable = false;
 				}
 			}
@@ -325,7 +325,7 @@ namespace BriteTra
 				// 避免未連線的狀態亦可以修改控制元件
 				if (_soldering.IsConnectStatus)
 				{
-					bool result = _belreRia.ModbusWrite_DownAlarmTempEnable(_soldering, true);
+					bool result = _quickSolderings.ModbusWrite_DownAlarmTempEnable(_soldering, true);
 					if (result == true) _soldering.DownAlarmTempEnable = true;
 				}
 			}
@@ -343,7 +343,7 @@ namespace BriteTra
 				// 避免未連線的狀態亦可以修改控制元件
 				if (_soldering.IsConnectStatus)
 				{
-					bool result = _belreRia.ModbusWrite_DownAlarmTempEnable(_soldering, false);
+					bool result = _quickSolderings.ModbusWrite_DownAlarmTempEnable(_soldering, false);
 					if (result == true) _soldering.DownAlarmTempEnable = false;
 				}
 			}
@@ -360,7 +360,7 @@ namespace BriteTra
 				// 避免未連線的狀態亦可以修改控制元件
 				if (_soldering.IsConnectStatus)
 				{
-					bool result = _belreRia.ModbusWrite_ESDCheckEnable(_soldering, true);
+					bool result = _quickSolderings.ModbusWrite_ESDCheckEnable(_soldering, true);
 					if (result == true) _soldering.ESDCheckEnable = true;
 				}
 			}
@@ -377,7 +377,7 @@ namespace BriteTra
 				// 避免未連線的狀態亦可以修改控制元件
 				if (_soldering.IsConnectStatus)
 				{
-					bool result = _belreRia.ModbusWrite_ESDCheckEnable(_soldering, false);
+					bool result = _quickSolderings.ModbusWrite_ESDCheckEnable(_soldering, false);
 					if (result == true) _soldering.ESDCheckEnable = false;
 				}
 			}
@@ -394,7 +394,7 @@ namespace BriteTra
 				// 避免未連線的狀態亦可以修改控制元件
 				if (_soldering.IsConnectStatus)
 				{
-					bool result = _belreRia.ModbusWrite_AutoShutdownEnable(_soldering, true);
+					bool result = _quickSolderings.ModbusWrite_AutoShutdownEnable(_soldering, true);
 					if (result == true) _soldering.AutoShutdownEnable = true;
 				}
 			}
@@ -411,7 +411,7 @@ namespace BriteTra
 				// 避免未連線的狀態亦可以修改控制元件
 				if (_soldering.IsConnectStatus)
 				{
-					bool result = _belreRia.ModbusWrite_AutoShutdownEnable(_soldering, false);
+					bool result = _quickSolderings.ModbusWrite_AutoShutdownEnable(_soldering, false);
 					if (result == true) _soldering.AutoShutdownEnable = false;
 				}
 			}
@@ -428,7 +428,7 @@ namespace BriteTra
 				// 避免未連線的狀態亦可以修改控制元件
 				if (_soldering.IsConnectStatus)
 				{
-					bool result = _belreRia.ModbusWrite_HibernateEnable(_soldering, true);
+					bool result = _quickSolderings.ModbusWrite_HibernateEnable(_soldering, true);
 					if (result == true) _soldering.HibernateEnable = true;
 				}
 
@@ -446,7 +446,7 @@ namespace BriteTra
 				// 避免未連線的狀態亦可以修改控制元件
 				if (_soldering.IsConnectStatus)
 				{
-					bool result = _belreRia.ModbusWrite_HibernateEnable(_soldering, false);
+					bool result = _quickSolderings.ModbusWrite_HibernateEnable(_soldering, false);
 					if (result == true) _soldering.HibernateEnable = false;
 				}
 			}
@@ -464,7 +464,7 @@ namespace BriteTra
 				// 避免未連線的狀態亦可以修改控制元件
 				if (_soldering.IsConnectStatus)
 				{
-					bool result = _belreRia.ModbusWrite_PowerOn(_soldering, true);
+					bool result = _quickSolderings.ModbusWrite_PowerOn(_soldering, true);
 					if (result == true) _soldering.PowerOn = true;
 				}
 			}
@@ -482,7 +482,7 @@ namespace BriteTra
 				// 避免未連線的狀態亦可以修改控制元件
 				if (_soldering.IsConnectStatus)
 				{
-					bool result = _belreRia.ModbusWrite_PowerOn(_soldering, false);
+					bool result = _quickSolderings.ModbusWrite_PowerOn(_soldering, false);
 					if (result == true) _soldering.PowerOn = false;
 				}
 			}
@@ -503,7 +503,7 @@ namespace BriteTra
 				{
 					// HibernateRadioButton writes false because the device flag means "not
 					// hibernate".
-					bool result = _belreRia.ModbusWrite_NotHibernate(_soldering, false);
+					bool result = _quickSolderings.ModbusWrite_NotHibernate(_soldering, false);
 					if (result == true) _soldering.NotHibernate = false;
 				}
 			}
@@ -522,7 +522,7 @@ namespace BriteTra
 				// 避免未連線的狀態亦可以修改控制元件
 				if (_soldering.IsConnectStatus)
 				{
-					bool result = _belreRia.ModbusWrite_NotHibernate(_soldering, true);
+					bool result = _quickSolderings.ModbusWrite_NotHibernate(_soldering, true);
 					if (result == true) _soldering.NotHibernate = true;
 				}
 			}
@@ -543,7 +543,7 @@ namespace BriteTra
 			// 避免未連線的狀態亦可以修改控制元件
 			if (_soldering.IsConnectStatus)
 			{
-				bool result = _belreRia.ModbusWrite_SettingTemperature(_soldering, _soldering.SettingTemperature);
+				bool result = _quickSolderings.ModbusWrite_SettingTemperature(_soldering, _soldering.SettingTemperature);
 				// ChannelUnit is changed only when the write succeeds.
 				if (result == true) _soldering.ChannelUnit = ChannelUnitLevel.CH0;
 			}
@@ -574,7 +574,7 @@ namespace BriteTra
 			{
 				// The result is not checked. The model already holds the value through the
 				// binding, whether or not the device accepts it.
-				bool result = _belreRia.ModbusWrite_UpAlarmTemperature(_soldering, _soldering.UpAlarmTemperature);
+				bool result = _quickSolderings.ModbusWrite_UpAlarmTemperature(_soldering, _soldering.UpAlarmTemperature);
 			}
 		}
 
@@ -590,7 +590,7 @@ namespace BriteTra
 			// 避免未連線的狀態亦可以修改控制元件
 			if (_soldering.IsConnectStatus)
 			{
-				bool result = _belreRia.ModbusWrite_DownAlarmTemperature(_soldering, _soldering.DownAlarmTemperature);
+				bool result = _quickSolderings.ModbusWrite_DownAlarmTemperature(_soldering, _soldering.DownAlarmTemperature);
 
 			}
 		}
@@ -635,7 +635,7 @@ namespace BriteTra
 			{
 				// The unit is sent together with the time, so the device reads HibernateTime in
 				// the unit currently selected by the radio buttons.
-				bool result = _belreRia.ModbusWrite_HibernateTime(_soldering, _soldering.AutoHibernateTimeUnit, _soldering.HibernateTime);
+				bool result = _quickSolderings.ModbusWrite_HibernateTime(_soldering, _soldering.AutoHibernateTimeUnit, _soldering.HibernateTime);
 			}
 		}
 
@@ -653,7 +653,7 @@ namespace BriteTra
 			// 避免未連線的狀態亦可以修改控制元件
 			if (_soldering.IsConnectStatus)
 			{
-				bool result = _belreRia.ModbusWrite_ShutdownTime(_soldering, _soldering.ShutdownTime);
+				bool result = _quickSolderings.ModbusWrite_ShutdownTime(_soldering, _soldering.ShutdownTime);
 			}
 		}
 
@@ -669,7 +669,7 @@ namespace BriteTra
 			// 避免未連線的狀態亦可以修改控制元件
 			if (_soldering.IsConnectStatus)
 			{
-				bool result = _belreRia.ModbusWrite_Ch1Temperature(_soldering, _soldering.CH1Temperature);
+				bool result = _quickSolderings.ModbusWrite_Ch1Temperature(_soldering, _soldering.CH1Temperature);
 			}
 		}
 
@@ -685,7 +685,7 @@ namespace BriteTra
 			// 避免未連線的狀態亦可以修改控制元件
 			if (_soldering.IsConnectStatus)
 			{
-				bool result = _belreRia.ModbusWrite_Ch2Temperature(_soldering, _soldering.CH2Temperature);
+				bool result = _quickSolderings.ModbusWrite_Ch2Temperature(_soldering, _soldering.CH2Temperature);
 			}
 		}
 
@@ -701,7 +701,7 @@ namespace BriteTra
 			// 避免未連線的狀態亦可以修改控制元件
 			if (_soldering.IsConnectStatus)
 			{
-				bool result = _belreRia.ModbusWrite_Ch3Temperature(_soldering, _soldering.CH3Temperature);
+				bool result = _quickSolderings.ModbusWrite_Ch3Temperature(_soldering, _soldering.CH3Temperature);
 			}
 		}
 

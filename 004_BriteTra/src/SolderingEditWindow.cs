@@ -45,7 +45,7 @@ namespace BriteTra
         /// </summary>
         private BusinessLogic _businessLogic;
         private QuickSerialPort _quickSerialPort;
-        private BelreRia _belreRia;
+        private QuickSolderings _quickSolderings;
         private QuickUsers _quickUser;
 
         /// <summary>
@@ -82,7 +82,7 @@ namespace BriteTra
             this._businessLogic = App.BusinessLogic;
             this._quickSerialPort = this._businessLogic.QuickSerialPort;
             this._quickUser = this._businessLogic.QuickUser;
-            this._belreRia = this._businessLogic.BelreRia;
+            this._quickSolderings = this._businessLogic.QuickSolderings;
             this._currentUserLogin = this._quickUser.CurrentUserLogin;
 
             // Fields are read from App.BusinessLogic first; the workers are fetched after
@@ -126,7 +126,7 @@ namespace BriteTra
         {
             // ItemsSource must be set before UpdateUIDataGrid, because the sort is applied to the
             // default view taken from ItemsSource.
-            this.DataGridEditSolderings.ItemsSource = this._belreRia.Solderings;  // 绑定 DataGrid 数据.
+            this.DataGridEditSolderings.ItemsSource = this._quickSolderings.Solderings;  // 绑定 DataGrid 数据.
             this.UpdateUIDataGrid();
 
             // The three workers start only after the grid is bound, so the status updates they
@@ -164,7 +164,7 @@ namespace BriteTra
         private void UpdateUIDataGrid()
         {
             // With no station list loaded, no sort is set up and the grid stays empty.
-            if (this._belreRia.Solderings != null)
+            if (this._quickSolderings.Solderings != null)
             {
                 // DataGrid 获取 DataList 集合对象.
                 ICollectionView dataView = CollectionViewSource.GetDefaultView(
@@ -209,7 +209,7 @@ namespace BriteTra
 
                     Action saveAction = () =>
                         {
-                            this._belreRia.SaveToDb_Single(soldering);
+                            this._quickSolderings.SaveToDb_Single(soldering);
                         };
 
                     {
@@ -249,7 +249,7 @@ namespace BriteTra
                         // not change what is saved.
                         Action saveAction = () =>
                         {
-                            this._belreRia.SaveToDb_Single(soldering);
+                            this._quickSolderings.SaveToDb_Single(soldering);
                         };
 
                         {
@@ -352,13 +352,13 @@ namespace BriteTra
             // 串口可用.
             if (this.IsSerialPortOk())
             {
-                FindSolderingWindow findSolderingWindow = new FindSolderingWindow(this._belreRia);
+                FindSolderingWindow findSolderingWindow = new FindSolderingWindow(this._quickSolderings);
                 // ShowDialog returns a nullable bool; only an explicit true saves all stations,
                 // while closing or cancelling the dialog saves nothing.
                 if (findSolderingWindow.ShowDialog() == true)
                 {
                     this.Cursor = Cursors.AppStarting;
-                    this._belreRia.SaveToDb_All();
+                    this._quickSolderings.SaveToDb_All();
                     this.Cursor = Cursors.Arrow;
                 }
             }
@@ -492,7 +492,7 @@ namespace BriteTra
         {
             // 连接了的电烙铁.
             List<SolderingTs> connectedSolderings =
-                this._belreRia.Solderings.Where(soldering => soldering.IsInUse && soldering.IsConnectStatus).ToList();
+                this._quickSolderings.Solderings.Where(soldering => soldering.IsInUse && soldering.IsConnectStatus).ToList();
             // The overview window gets a new collection holding the stations connected when the
             // command ran; later connect or disconnect changes do not add or remove its rows.
             ObservableCollection<SolderingTs> connectedSolderingsObservable = new ObservableCollection<SolderingTs>(connectedSolderings);
@@ -507,7 +507,7 @@ namespace BriteTra
             }
 
             TotalSolderingsHighAuthorityWindow totalSolderingsHighAuthorityWindow = new TotalSolderingsHighAuthorityWindow(
-                this._belreRia, connectedSolderingsObservable, this._currentUserLogin);
+                this._quickSolderings, connectedSolderingsObservable, this._currentUserLogin);
             totalSolderingsHighAuthorityWindow.ShowDialog();
 
             e.Handled = true;  // 表示此事件已完全处理，并且不应将其进一步发送。如果此处理应停止路由，请设置 true ; 否则为 false.
@@ -539,7 +539,7 @@ namespace BriteTra
         {
             // 连接了的电烙铁.
             List<SolderingTs> connectedSolderings =
-                this._belreRia.Solderings.Where(soldering => soldering.IsInUse && soldering.IsConnectStatus).ToList();
+                this._quickSolderings.Solderings.Where(soldering => soldering.IsInUse && soldering.IsConnectStatus).ToList();
             ObservableCollection<SolderingTs> connectedSolderingsObservable = new ObservableCollection<SolderingTs>(connectedSolderings);
             int nCounter = connectedSolderingsObservable.Count;
 
@@ -552,7 +552,7 @@ namespace BriteTra
             }
 
             TotalSolderingsMidAuthorityWindow totalSolderingsMidAuthorityWindow = new TotalSolderingsMidAuthorityWindow(
-                this._belreRia, connectedSolderingsObservable, this._currentUserLogin);
+                this._quickSolderings, connectedSolderingsObservable, this._currentUserLogin);
             totalSolderingsMidAuthorityWindow.ShowDialog();
 
             e.Handled = true;  // 表示此事件已完全处理，并且不应将其进一步发送。如果此处理应停止路由，请设置 true ; 否则为 false.
@@ -584,7 +584,7 @@ namespace BriteTra
         {
             // 连接了的电烙铁.
             List<SolderingTs> connectedSolderings =
-                this._belreRia.Solderings.Where(soldering => soldering.IsInUse && soldering.IsConnectStatus).ToList();
+                this._quickSolderings.Solderings.Where(soldering => soldering.IsInUse && soldering.IsConnectStatus).ToList();
             ObservableCollection<SolderingTs> connectedSolderingsObservable = new ObservableCollection<SolderingTs>(connectedSolderings);
             int nCounter = connectedSolderingsObservable.Count;
 
@@ -597,7 +597,7 @@ namespace BriteTra
             }
 
             TotalSolderingsLowAuthorityWindow totalSolderingsLowAuthorityWindow = new TotalSolderingsLowAuthorityWindow(
-                this._belreRia, connectedSolderingsObservable, this._currentUserLogin);
+                this._quickSolderings, connectedSolderingsObservable, this._currentUserLogin);
             totalSolderingsLowAuthorityWindow.ShowDialog();
 
             e.Handled = true;  // 表示此事件已完全处理，并且不应将其进一步发送。如果此处理应停止路由，请设置 true ; 否则为 false.
@@ -681,9 +681,9 @@ namespace BriteTra
             {
                 // The order matters: connection status is refreshed first, and the serial number
                 // and byte reads then cover only stations found connected.
-                this._belreRia.Update_IsConnectStatus_SolderingsInUse();
-                this._belreRia.Update_SerialNumber_SolderingsConnected();
-                this._belreRia.Update_AllBytes_SolderingsConnected();
+                this._quickSolderings.Update_IsConnectStatus_SolderingsInUse();
+                this._quickSolderings.Update_SerialNumber_SolderingsConnected();
+                this._quickSolderings.Update_AllBytes_SolderingsConnected();
             }
 
             this.Cursor = Cursors.Arrow;
@@ -698,7 +698,7 @@ namespace BriteTra
         {
             this.Cursor = Cursors.AppStarting;
 
-            this._belreRia.SaveToDb_All();
+            this._quickSolderings.SaveToDb_All();
 
             this.Cursor = Cursors.Arrow;
         }
@@ -736,7 +736,7 @@ namespace BriteTra
         /// <param name="e">DoWorkEventArgs 类型变量, 表示事件数据.</param>
         private void BackgroundWorkerReceiveSlaveAddress_DoWork(object sender, DoWorkEventArgs e)
         {
-            BriteTra.QuickWorker.WorkerReceiveReadSlaveAddress.DoWork(this._belreRia, this._backgroundWorkerReceiveSlaveAddress);
+            BriteTra.QuickWorker.WorkerReceiveReadSlaveAddress.DoWork(this._quickSolderings, this._backgroundWorkerReceiveSlaveAddress);
 
             // Setting e.Cancel marks the run as cancelled for RunWorkerCompleted when the stop was
             // requested during DoWork.
@@ -783,7 +783,7 @@ namespace BriteTra
         /// <param name="e">DoWorkEventArgs 类型变量, 表示事件数据.</param>
         private void BackgroundWorkerCheckConnection_DoWork(object sender, DoWorkEventArgs e)
         {
-            BriteTra.QuickWorker.WorkerUpdateIsConnectedStatus.DoWork_Check_Connection(this._belreRia, this._backgroundWorkerCheckConnection);
+            BriteTra.QuickWorker.WorkerUpdateIsConnectedStatus.DoWork_Check_Connection(this._quickSolderings, this._backgroundWorkerCheckConnection);
 
             // Same cancellation report as the slave address worker.
             if (this._backgroundWorkerCheckConnection.CancellationPending)
@@ -808,7 +808,7 @@ namespace BriteTra
         /// <param name="e">DoWorkEventArgs 类型变量, 表示事件数据.</param>
         private void BackgroundWorkerCheckDisconnection_DoWork(object sender, DoWorkEventArgs e)
         {
-            BriteTra.QuickWorker.WorkerUpdateIsConnectedStatus.DoWork_Check_Disconnection(this._belreRia, this._backgroundWorkerCheckDisconnection);
+            BriteTra.QuickWorker.WorkerUpdateIsConnectedStatus.DoWork_Check_Disconnection(this._quickSolderings, this._backgroundWorkerCheckDisconnection);
 
             // Same cancellation report as the slave address worker.
             if (this._backgroundWorkerCheckDisconnection.CancellationPending)

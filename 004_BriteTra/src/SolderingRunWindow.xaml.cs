@@ -36,7 +36,7 @@ namespace BriteTra
         private QuickSerialPort _quickSerialPort;
 
         // 快捷访问Business Logic的 “焊机总观” 单类实例
-        private BelreRia _belreRia;
+        private QuickSolderings _quickSolderings;
 
         // 快捷访问Business Logic的 “主界面运行比如Show or Hide列” 单例
         private QuickRunWindowSetting _quickRunWindowSetting;
@@ -75,7 +75,7 @@ namespace BriteTra
             _currentUserLogin = _businessLogic.QuickUser.CurrentUserLogin;
 
             // 快捷访问Business Logic的 “焊机总观” 单类实例
-            _belreRia = _businessLogic.BelreRia;
+            _quickSolderings = _businessLogic.QuickSolderings;
 
             // 快捷访问Business Logic的 “主界面运行比如Show or Hide列” 单例
             _quickRunWindowSetting = _businessLogic.QuickRunWindowSetting;
@@ -117,7 +117,7 @@ namespace BriteTra
         private void SolderingMainWindow_Loaded(object sender, RoutedEventArgs e)
         {
             // 绑定DataGrid的 “焊机数据列表”
-            DataGridSolderingsInUse.ItemsSource = _belreRia.Solderings;
+            DataGridSolderingsInUse.ItemsSource = _quickSolderings.Solderings;
 
             // 更新DataGrid的 “排序”
             DataGrid_UpdateUI_Sort();
@@ -262,7 +262,7 @@ namespace BriteTra
         private void ShowTotalSolderingsHighAuthorityWindowCommand_Executed(object sender, ExecutedRoutedEventArgs e)
         {
             // Linq: 焊机总台数 >= 1
-            List<SolderingTs> solderingTss = _belreRia.Solderings.Where(soldering =>
+            List<SolderingTs> solderingTss = _quickSolderings.Solderings.Where(soldering =>
             {
                 // Only controllers that are both in use and connected are passed to the group
                 // window; the list is copied, so later changes to Solderings do not reach the open
@@ -285,7 +285,7 @@ namespace BriteTra
 
             TotalSolderingsHighAuthorityWindow win = new TotalSolderingsHighAuthorityWindow
                                                         (
-                                                            _belreRia,
+                                                            _quickSolderings,
                                                             selectedSolderingTss,
                                                             _currentUserLogin
                                                         );
@@ -299,7 +299,7 @@ namespace BriteTra
         private void ShowTotalSolderingsMidAuthorityWindowCommand_Executed(object sender, ExecutedRoutedEventArgs e)
         {
             // Linq: 焊机总台数 >= 1
-            List<SolderingTs> solderingTss = _belreRia.Solderings.Where(soldering =>
+            List<SolderingTs> solderingTss = _quickSolderings.Solderings.Where(soldering =>
             {
                 return soldering.IsInUse && soldering.IsConnectStatus;
             }).ToList();
@@ -319,7 +319,7 @@ namespace BriteTra
 
             // Show Window
             TotalSolderingsMidAuthorityWindow win
-                = new TotalSolderingsMidAuthorityWindow(_belreRia, selectedSolderingTss, _currentUserLogin);
+                = new TotalSolderingsMidAuthorityWindow(_quickSolderings, selectedSolderingTss, _currentUserLogin);
             win.ShowDialog();
 
             // 关联命令: 窗口成功加载
@@ -329,7 +329,7 @@ namespace BriteTra
         private void ShowTotalSolderingsLowAuthorityWindowCommand_Executed(object sender, ExecutedRoutedEventArgs e)
         {
             // Linq: 焊机总台数 >= 1
-            List<SolderingTs> solderingTss = _belreRia.Solderings.Where(soldering =>
+            List<SolderingTs> solderingTss = _quickSolderings.Solderings.Where(soldering =>
             {
                 return soldering.IsInUse && soldering.IsConnectStatus;
             }).ToList();
@@ -348,7 +348,7 @@ namespace BriteTra
 
             TotalSolderingsLowAuthorityWindow win = new TotalSolderingsLowAuthorityWindow
                                                     (
-                                                        _belreRia,
+                                                        _quickSolderings,
                                                         selectedSolderingTss,
                                                         _currentUserLogin
                                                     );
@@ -368,7 +368,7 @@ namespace BriteTra
             SolderingTs curSoldering = (SolderingTs)btn.Tag;
 
             // 弹出新窗口：高等权限
-            SingleSolderingHighAuthorityWindow win = new SingleSolderingHighAuthorityWindow(curSoldering, _belreRia, _currentUserLogin);
+            SingleSolderingHighAuthorityWindow win = new SingleSolderingHighAuthorityWindow(curSoldering, _quickSolderings, _currentUserLogin);
             win.ShowDialog();
         }
 
@@ -380,7 +380,7 @@ namespace BriteTra
             SolderingTs curSoldering = (SolderingTs)btn.Tag;
 
             // 新窗口：中级权限
-            SingleSolderingMidAuthorityWindow win = new SingleSolderingMidAuthorityWindow(curSoldering, _belreRia, _currentUserLogin);
+            SingleSolderingMidAuthorityWindow win = new SingleSolderingMidAuthorityWindow(curSoldering, _quickSolderings, _currentUserLogin);
             win.ShowDialog();
         }
 
@@ -392,7 +392,7 @@ namespace BriteTra
             SolderingTs curSoldering = (SolderingTs)btn.Tag;
 
             // 新窗口：低等权限
-            SingleSolderingLowAuthorityWindow win = new SingleSolderingLowAuthorityWindow(curSoldering, _belreRia, _currentUserLogin);
+            SingleSolderingLowAuthorityWindow win = new SingleSolderingLowAuthorityWindow(curSoldering, _quickSolderings, _currentUserLogin);
             win.ShowDialog();
         }
 
@@ -446,13 +446,13 @@ namespace BriteTra
             if (IsSerialPortOk())
             {
                 // 刷新焊机的 “连接状态”
-                _belreRia.Update_IsConnectStatus_SolderingsInUse();
+                _quickSolderings.Update_IsConnectStatus_SolderingsInUse();
 
                 // 更新已连接焊机的序列号
-                _belreRia.Update_SerialNumber_SolderingsConnected();
+                _quickSolderings.Update_SerialNumber_SolderingsConnected();
 
                 // 更新已连接焊机的全部数据
-                _belreRia.Update_AllBytes_SolderingsConnected();
+                _quickSolderings.Update_AllBytes_SolderingsConnected();
 
                 // Reloads the rows, so their enabling follows the new connection status.
                 DataGridSolderingsInUse.Items.Refresh();
@@ -502,7 +502,7 @@ namespace BriteTra
         private void BackgroundWorkerUpdateDataGrid_DoWork(object sender, DoWorkEventArgs e)
         {
             // 后台任务: 更新焊机
-            WorkerUpdateSolderings.DoWork(_belreRia, _backgroundWorkerUpdateDataGrid);
+            WorkerUpdateSolderings.DoWork(_quickSolderings, _backgroundWorkerUpdateDataGrid);
 
             // CancelAsync only raises CancellationPending; the worker loop must observe it and
             // return, and setting e.Cancel here is what makes RunWorkerCompleted report Cancelled
@@ -570,7 +570,7 @@ namespace BriteTra
         private void BackgroundWorkerCheckAlarm_DoWork(object sender, DoWorkEventArgs e)
         {
             // 后台任务：检测报警
-            WorkerCheckAlarm.DoWork(_belreRia, _backgroundWorkerCheckAlarm);
+            WorkerCheckAlarm.DoWork(_quickSolderings, _backgroundWorkerCheckAlarm);
 
             if (_backgroundWorkerCheckAlarm.CancellationPending)
             {

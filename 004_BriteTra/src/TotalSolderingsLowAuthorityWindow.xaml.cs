@@ -20,21 +20,21 @@ namespace BriteTra
         /// Shared with the caller; stations are edited in place and saved back on close.
         /// </summary>
         private ObservableCollection<SolderingTs> _solderings = null;
-        private BelreRia _belreRia = null;
-        private CalleLio _calleLio = null;
+        private QuickSolderings _quickSolderings = null;
+        private QuickAllSolderingsSetting _quickAllSolderingsSetting = null;
         /// <summary>
-        /// Shared settings from CalleLio; the tab binds to them and they are saved on close.
+        /// Shared settings from QuickAllSolderingsSetting; the tab binds to them and they are saved on close.
         /// </summary>
         private TotalSolderingSetting _totalSolderingSetting = null;
         #endregion - Private Field -
 
         #region - Constructor -
-        public TotalSolderingsLowAuthorityWindow(BelreRia belreRia, ObservableCollection<SolderingTs> solderings, UserLogin currentUserLogin)
+        public TotalSolderingsLowAuthorityWindow(QuickSolderings quickSolderings, ObservableCollection<SolderingTs> solderings, UserLogin currentUserLogin)
         {
-            this._belreRia = belreRia;
+            this._quickSolderings = quickSolderings;
             this._solderings = solderings;
-            this._calleLio = App.BusinessLogic.CalleLio;
-            this._totalSolderingSetting = App.BusinessLogic.CalleLio.TotalSolderingSetting;
+            this._quickAllSolderingsSetting = App.BusinessLogic.QuickAllSolderingsSetting;
+            this._totalSolderingSetting = App.BusinessLogic.QuickAllSolderingsSetting.TotalSolderingSetting;
 
             this.InitializeComponent();
 
@@ -84,8 +84,8 @@ namespace BriteTra
                 soldering.IsReceivingWriting = false;
             }
 
-            _calleLio.Save();
-            _belreRia.SaveToDb_List(_solderings);
+            _quickAllSolderingsSetting.Save();
+            _quickSolderings.SaveToDb_List(_solderings);
         }
         #endregion - Window Event -
 
@@ -113,7 +113,7 @@ namespace BriteTra
                     // succeeds, so a failed station keeps its old channel.
                     if (_selectedSoldering.IsConnectStatus == true)
                     {
-                        bool result = _belreRia.ModbusWrite_Channel(_selectedSoldering, ChannelUnitLevel.CH1);
+                        bool result = _quickSolderings.ModbusWrite_Channel(_selectedSoldering, ChannelUnitLevel.CH1);
                         if (result == true)
                         {
                             _selectedSoldering.ChannelUnit = ChannelUnitLevel.CH1;
@@ -142,7 +142,7 @@ namespace BriteTra
                     SolderingTs _selectedSoldering = item as SolderingTs;
                     if (_selectedSoldering.IsConnectStatus == true)
                     {
-                        bool result = _belreRia.ModbusWrite_Channel(_selectedSoldering, ChannelUnitLevel.CH2);
+                        bool result = _quickSolderings.ModbusWrite_Channel(_selectedSoldering, ChannelUnitLevel.CH2);
                         if (result == true)
                         {
                             _selectedSoldering.ChannelUnit = ChannelUnitLevel.CH2;
@@ -171,7 +171,7 @@ namespace BriteTra
                     SolderingTs _selectedSoldering = item as SolderingTs;
                     if (_selectedSoldering.IsConnectStatus == true)
                     {
-                        bool result = _belreRia.ModbusWrite_Channel(_selectedSoldering, ChannelUnitLevel.CH3);
+                        bool result = _quickSolderings.ModbusWrite_Channel(_selectedSoldering, ChannelUnitLevel.CH3);
                         if (result == true)
                         {
                             _selectedSoldering.ChannelUnit = ChannelUnitLevel.CH3;
@@ -205,7 +205,7 @@ namespace BriteTra
                     // skipped.
                     if (_selectedSoldering.IsConnectStatus == true)
                     {
-                        bool result = _belreRia.ModbusWrite_BuzzOn(_selectedSoldering, true);
+                        bool result = _quickSolderings.ModbusWrite_BuzzOn(_selectedSoldering, true);
                         if (result == true)
                         {
                             _selectedSoldering.BuzzOn = true;
@@ -235,7 +235,7 @@ namespace BriteTra
                     SolderingTs _selectedSoldering = item as SolderingTs;
                     if (_selectedSoldering.IsConnectStatus == true)
                     {
-                        bool result = _belreRia.ModbusWrite_BuzzOn(_selectedSoldering, false);
+                        bool result = _quickSolderings.ModbusWrite_BuzzOn(_selectedSoldering, false);
                         if (result == true)
                         {
                             _selectedSoldering.BuzzOn = false;

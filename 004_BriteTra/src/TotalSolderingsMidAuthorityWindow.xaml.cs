@@ -21,23 +21,23 @@ namespace BriteTra
     {
         ObservableCollection<SolderingTs> _solderings;
 
-        BelreRia _belreRia;
-        CalleLio _calleLio;
+        QuickSolderings _quickSolderings;
+        QuickAllSolderingsSetting _quickAllSolderingsSetting;
         TotalSolderingSetting _totalSolderingSetting;
 
         /// <summary>
         /// The global settings come from App.BusinessLogic, not from a parameter, so the edits here
         /// go to the shared instance that other windows also see.
         /// </summary>
-        public TotalSolderingsMidAuthorityWindow(BelreRia belreRia, ObservableCollection<SolderingTs> solderings, UserLogin currentUserLogin)
+        public TotalSolderingsMidAuthorityWindow(QuickSolderings quickSolderings, ObservableCollection<SolderingTs> solderings, UserLogin currentUserLogin)
         {
-            _belreRia = belreRia;
+            _quickSolderings = quickSolderings;
             _solderings = solderings;
             // _totalSolderingSetting is the same object as
-            // _calleLio.TotalSolderingSetting. Saving the parent on close
+            // _quickAllSolderingsSetting.TotalSolderingSetting. Saving the parent on close
             // persists edits made through this reference.
-            _calleLio = App.BusinessLogic.CalleLio;
-            _totalSolderingSetting = App.BusinessLogic.CalleLio.TotalSolderingSetting;
+            _quickAllSolderingsSetting = App.BusinessLogic.QuickAllSolderingsSetting;
+            _totalSolderingSetting = App.BusinessLogic.QuickAllSolderingsSetting.TotalSolderingSetting;
             InitializeComponent();
             
             lstSolderings.ItemsSource = _solderings;
@@ -113,9 +113,9 @@ namespace BriteTra
                 solderingView.IsReceivingWriting = false;
             }
             //关闭窗口时保存总体界面设置
-            _calleLio.Save();
+            _quickAllSolderingsSetting.Save();
             //关闭窗口时保存所有焊台界面设置
-            _belreRia.SaveToDb_List(_solderings);
+            _quickSolderings.SaveToDb_List(_solderings);
         }
 
         #region 私有函数
@@ -309,7 +309,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_PowerOn(solderingView, true);
+                        bool result = _quickSolderings.ModbusWrite_PowerOn(solderingView, true);
                         if (result)
                         {
                             solderingView.PowerOn = true;
@@ -334,7 +334,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_PowerOn(solderingView, false);
+                        bool result = _quickSolderings.ModbusWrite_PowerOn(solderingView, false);
                         if (result)
                         {
                             solderingView.PowerOn = false;
@@ -368,7 +368,7 @@ namespace BriteTra
                             // The flag is set even if the write below throws, so a failed station
                             // keeps ForceShutdown=true and also gets IsConnectStatus=false.
                             solderingView.ForceShutdown = true;
-                            _belreRia.ModbusWrite_ForceShutdown(solderingView);
+                            _quickSolderings.ModbusWrite_ForceShutdown(solderingView);
                         }
                         catch (Exception)
                         {
@@ -399,7 +399,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_AutoShutdownEnable(solderingView, true);
+                        bool result = _quickSolderings.ModbusWrite_AutoShutdownEnable(solderingView, true);
                         if (result)
                         {
                             solderingView.AutoShutdownEnable = true;
@@ -422,7 +422,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_AutoShutdownEnable(solderingView, false);
+                        bool result = _quickSolderings.ModbusWrite_AutoShutdownEnable(solderingView, false);
                         if (result)
                         {
                             solderingView.AutoShutdownEnable = false;
@@ -464,7 +464,7 @@ namespace BriteTra
                     {
                         // The cached ShutdownTime is updated only from the result of this call,
                         // and only for connected stations.
-                        bool result = _belreRia.ModbusWrite_ShutdownTime(solderingView, _totalSolderingSetting.ShutdownTime);
+                        bool result = _quickSolderings.ModbusWrite_ShutdownTime(solderingView, _totalSolderingSetting.ShutdownTime);
                         if (result)
                         {
                             solderingView.ShutdownTime = _totalSolderingSetting.ShutdownTime;
@@ -490,7 +490,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_HibernateEnable(solderingView, true);
+                        bool result = _quickSolderings.ModbusWrite_HibernateEnable(solderingView, true);
                         if (result)
                         {
                             solderingView.HibernateEnable = true;
@@ -513,7 +513,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_HibernateEnable(solderingView, false);
+                        bool result = _quickSolderings.ModbusWrite_HibernateEnable(solderingView, false);
                         if (result)
                         {
                             solderingView.HibernateEnable = false;
@@ -547,10 +547,10 @@ namespace BriteTra
                         if (!solderingView.HibernateEnable)
                         {
 
-                            bool result = _belreRia.ModbusWrite_HibernateEnable(solderingView, true);
+                            bool result = _quickSolderings.ModbusWrite_HibernateEnable(solderingView, true);
                             if (result)
                             {
-                                result = _belreRia.ModbusWrite_NotHibernate(solderingView, false);
+                                result = _quickSolderings.ModbusWrite_NotHibernate(solderingView, false);
                                 if (result)
                                 {
                                     solderingView.HibernateEnable = true;
@@ -561,7 +561,7 @@ namespace BriteTra
                         }
                         else
                         {
-                            bool result = _belreRia.ModbusWrite_NotHibernate(solderingView, false);
+                            bool result = _quickSolderings.ModbusWrite_NotHibernate(solderingView, false);
                             if (result)
                             {
                                 solderingView.NotHibernate = false;
@@ -588,7 +588,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_NotHibernate(solderingView, true);
+                        bool result = _quickSolderings.ModbusWrite_NotHibernate(solderingView, true);
                         if (result)
                         {
                             solderingView.NotHibernate = true;
@@ -651,7 +651,7 @@ namespace BriteTra
                     if (solderingView.IsConnectStatus)
                     {
                         // The cached unit and time both update only when this call returns true.
-                        bool result = _belreRia.ModbusWrite_HibernateTime(solderingView, _totalSolderingSetting.AutoHibernateTimeUnit, _totalSolderingSetting.HibernateTime);
+                        bool result = _quickSolderings.ModbusWrite_HibernateTime(solderingView, _totalSolderingSetting.AutoHibernateTimeUnit, _totalSolderingSetting.HibernateTime);
                         if (result)
                         {
                             solderingView.AutoHibernateTimeUnit = _totalSolderingSetting.AutoHibernateTimeUnit;
@@ -678,7 +678,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_ESDCheckEnable(solderingView, true);
+                        bool result = _quickSolderings.ModbusWrite_ESDCheckEnable(solderingView, true);
                         if (result)
                         {
                             solderingView.ESDCheckEnable = true;
@@ -701,7 +701,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_ESDCheckEnable(solderingView, false);
+                        bool result = _quickSolderings.ModbusWrite_ESDCheckEnable(solderingView, false);
                         if (result)
                         {
                             solderingView.ESDCheckEnable = false;
@@ -793,7 +793,7 @@ namespace BriteTra
                     }
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_SettingTemperature(solderingView, _totalSolderingSetting.SettingTemperature);
+                        bool result = _quickSolderings.ModbusWrite_SettingTemperature(solderingView, _totalSolderingSetting.SettingTemperature);
                         if (result)
                         {
                             solderingView.SettingTemperature = _totalSolderingSetting.SettingTemperature;
@@ -960,7 +960,7 @@ namespace BriteTra
                     }
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_Ch1Temperature(solderingView, _totalSolderingSetting.CH1Temperature);
+                        bool result = _quickSolderings.ModbusWrite_Ch1Temperature(solderingView, _totalSolderingSetting.CH1Temperature);
                         if (result)
                         {
                             solderingView.CH1Temperature = _totalSolderingSetting.CH1Temperature;
@@ -1041,7 +1041,7 @@ namespace BriteTra
                     }
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_Ch2Temperature(solderingView, _totalSolderingSetting.CH2Temperature);
+                        bool result = _quickSolderings.ModbusWrite_Ch2Temperature(solderingView, _totalSolderingSetting.CH2Temperature);
                         if (result)
                         {
                             solderingView.CH2Temperature = _totalSolderingSetting.CH2Temperature;
@@ -1122,7 +1122,7 @@ namespace BriteTra
                     }
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_Ch3Temperature(solderingView, _totalSolderingSetting.CH3Temperature);
+                        bool result = _quickSolderings.ModbusWrite_Ch3Temperature(solderingView, _totalSolderingSetting.CH3Temperature);
                         if (result)
                         {
                             solderingView.CH3Temperature = _totalSolderingSetting.CH3Temperature;
@@ -1152,7 +1152,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_UpAlarmTempEnable(solderingView, true);
+                        bool result = _quickSolderings.ModbusWrite_UpAlarmTempEnable(solderingView, true);
                         if (result)
                         {
                             solderingView.UpAlarmTempEnable = true;
@@ -1175,7 +1175,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_UpAlarmTempEnable(solderingView, false);
+                        bool result = _quickSolderings.ModbusWrite_UpAlarmTempEnable(solderingView, false);
                         if (result)
                         {
                             solderingView.UpAlarmTempEnable = false;
@@ -1218,7 +1218,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_UpAlarmTemperature(solderingView, _totalSolderingSetting.UpAlarmTemperature);
+                        bool result = _quickSolderings.ModbusWrite_UpAlarmTemperature(solderingView, _totalSolderingSetting.UpAlarmTemperature);
                         if (result)
                         {
                             solderingView.UpAlarmTemperature = _totalSolderingSetting.UpAlarmTemperature;
@@ -1241,7 +1241,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_DownAlarmTempEnable(solderingView, true);
+                        bool result = _quickSolderings.ModbusWrite_DownAlarmTempEnable(solderingView, true);
                         if (result)
                         {
                             solderingView.DownAlarmTempEnable = true;
@@ -1264,7 +1264,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_DownAlarmTempEnable(solderingView, false);
+                        bool result = _quickSolderings.ModbusWrite_DownAlarmTempEnable(solderingView, false);
                         if (result)
                         {
                             solderingView.DownAlarmTempEnable = false;
@@ -1306,7 +1306,7 @@ namespace BriteTra
                 {
                     if (solderingView.IsConnectStatus)
                     {
-                        bool result = _belreRia.ModbusWrite_DownAlarmTemperature(solderingView, _totalSolderingSetting.DownAlarmTemperature);
+                        bool result = _quickSolderings.ModbusWrite_DownAlarmTemperature(solderingView, _totalSolderingSetting.DownAlarmTemperature);
                         if (result)
                         {
                             solderingView.DownAlarmTemperature = _totalSolderingSetting.DownAlarmTemperature;

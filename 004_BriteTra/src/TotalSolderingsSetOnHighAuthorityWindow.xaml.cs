@@ -24,22 +24,22 @@ namespace BriteTra
         /// Shared with the caller; stations are edited in place and saved back on close.
         /// </summary>
         private ObservableCollection<SolderingTs> _solderings = null;
-        private BelreRia _belreRia = null;
-        private CalleLio _calleLio = null;
+        private QuickSolderings _quickSolderings = null;
+        private QuickAllSolderingsSetting _quickAllSolderingsSetting = null;
         /// <summary>
-        /// Shared settings from CalleLio; the tab binds to them and they are saved on close.
+        /// Shared settings from QuickAllSolderingsSetting; the tab binds to them and they are saved on close.
         /// </summary>
         private TotalSolderingSetting _totalSolderingSetting = null;
         #endregion - Private Field -
 
 
         #region - Constructor -
-        public TotalSolderingsHighAuthorityWindow(BelreRia belreRia, ObservableCollection<SolderingTs> solderings, UserLogin currentUserLogin)
+        public TotalSolderingsHighAuthorityWindow(QuickSolderings quickSolderings, ObservableCollection<SolderingTs> solderings, UserLogin currentUserLogin)
         {
-            this._belreRia = belreRia;
+            this._quickSolderings = quickSolderings;
             this._solderings = solderings;
-            this._calleLio = App.BusinessLogic.CalleLio;
-            this._totalSolderingSetting = App.BusinessLogic.CalleLio.TotalSolderingSetting;
+            this._quickAllSolderingsSetting = App.BusinessLogic.QuickAllSolderingsSetting;
+            this._totalSolderingSetting = App.BusinessLogic.QuickAllSolderingsSetting.TotalSolderingSetting;
 
             this.InitializeComponent();
 
@@ -98,8 +98,8 @@ namespace BriteTra
                 soldering.IsReceivingWriting = false;
             }
 
-            _calleLio.Save();
-            _belreRia.SaveToDb_List(_solderings);
+            _quickAllSolderingsSetting.Save();
+            _quickSolderings.SaveToDb_List(_solderings);
         }
         #endregion - Window Event -
 
@@ -124,7 +124,7 @@ namespace BriteTra
                     // after its write succeeds, so a failed write keeps the old value.
                     if (_selectedSoldering.IsConnectStatus == true)
                     {
-                        bool result = _belreRia.ModbusWrite_IsFahrenheit(_selectedSoldering, false);
+                        bool result = _quickSolderings.ModbusWrite_IsFahrenheit(_selectedSoldering, false);
                         if (result == true)
                         {
                             _selectedSoldering.IsFahrenheit = false;
@@ -151,7 +151,7 @@ namespace BriteTra
                     SolderingTs _selectedSoldering = item as SolderingTs;
                     if (_selectedSoldering.IsConnectStatus == true)
                     {
-                        bool result = _belreRia.ModbusWrite_IsFahrenheit(_selectedSoldering, true);
+                        bool result = _quickSolderings.ModbusWrite_IsFahrenheit(_selectedSoldering, true);
                         if (result == true)
                         {
                             _selectedSoldering.IsFahrenheit = true;
@@ -193,7 +193,7 @@ namespace BriteTra
                             newPassword--;
                         }
 
-                        bool result = _belreRia.ModbusWrite_Password(_selectedSoldering, newPassword);
+                        bool result = _quickSolderings.ModbusWrite_Password(_selectedSoldering, newPassword);
                         if (result == true)
                         {
                             _selectedSoldering.Password = newPassword;
@@ -235,7 +235,7 @@ namespace BriteTra
                     SolderingTs _selectedSoldering = item as SolderingTs;
                     if (_selectedSoldering.IsConnectStatus == true)
                     {
-                        bool result = _belreRia.ModbusWrite_Password(_selectedSoldering, 0);
+                        bool result = _quickSolderings.ModbusWrite_Password(_selectedSoldering, 0);
                         if (result == true)
                         {
                             _selectedSoldering.Password = 0;
@@ -270,7 +270,7 @@ namespace BriteTra
                     {
                         // Every connected selected station gets the same shared password, even one
                         // that already holds it.
-                        bool result = _belreRia.ModbusWrite_Password(_selectedSoldering, _totalSolderingSetting.Password);
+                        bool result = _quickSolderings.ModbusWrite_Password(_selectedSoldering, _totalSolderingSetting.Password);
                         if (result == true)
                         {
                             _selectedSoldering.Password = _totalSolderingSetting.Password;

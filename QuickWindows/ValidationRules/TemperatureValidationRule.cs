@@ -44,7 +44,7 @@ namespace QuickWindows.ValidationRules
 
     /// <summary>
     /// A hibernate time: 0-59 seconds, or minutes that still fit in the station's byte once 59 is
-    /// added to them (BelreRia.ModbusWrite_HibernateTime), 1-196.
+    /// added to them (QuickSolderings.ModbusWrite_HibernateTime), 1-196.
     /// </summary>
     public class TimeValidationRule : ValidationRule
     {

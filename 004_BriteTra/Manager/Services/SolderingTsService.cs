@@ -18,7 +18,7 @@ namespace BriteTra.Services
             var response = new GetSolderingTsResponse { OccurDate = DateTime.Now };
             try
             {
-                response.SolderingTsList = App.BusinessLogic.BelreRia.Solderings.Select(s => new SolderingTsDTO
+                response.SolderingTsList = App.BusinessLogic.QuickSolderings.Solderings.Select(s => new SolderingTsDTO
                 {
                     SlaveAddress = s.SlaveAddress,
                     CurrentTemperature = s.CurrentTemperature,

@@ -15,7 +15,7 @@ namespace BriteTra.QuickWorker
         /// Polls every 200 ms until the worker is cancelled; a null worker means the loop never
         /// ends.
         /// </summary>
-        public static void DoWork(ViewModel.BelreRia belreRia, BackgroundWorker backgroundWorker)
+        public static void DoWork(ViewModel.QuickSolderings quickSolderings, BackgroundWorker backgroundWorker)
         {
             System.Media.SoundPlayer mediaPlayer = new System.Media.SoundPlayer();
             // Relative path, resolved against the process working directory at play time.
@@ -33,7 +33,7 @@ namespace BriteTra.QuickWorker
                 }
 
                 //查出温度不同的
-                List<ZalriVo.Soldering.SolderingTs> listSolderingTs = belreRia.Solderings
+                List<ZalriVo.Soldering.SolderingTs> listSolderingTs = quickSolderings.Solderings
                     .Where(soldering => soldering.IsInUse == true && soldering.IsConnectStatus == true)
                     .ToList();
                 // Works on a snapshot, so stations that connect or drop during a pass are picked

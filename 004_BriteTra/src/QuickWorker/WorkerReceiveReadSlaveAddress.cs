@@ -17,7 +17,7 @@ namespace BriteTra.QuickWorker
         /// Polls once a second for a station reporting its address; a null worker means it runs
         /// until the process ends.
         /// </summary>
-        public static void DoWork(ViewModel.BelreRia belreRia, BackgroundWorker backgroundWorker)
+        public static void DoWork(ViewModel.QuickSolderings quickSolderings, BackgroundWorker backgroundWorker)
         {
             while (true)
             {
@@ -29,20 +29,20 @@ namespace BriteTra.QuickWorker
 
                 try
                 {
-                    var response = belreRia.ModbusSoldering.Transport.Read_Address_SlaveSolderingSend();
-                    var soldering = belreRia.Solderings.Where(one => one.SlaveAddress == response.SlaveAddress).FirstOrDefault();
+                    var response = quickSolderings.ModbusSoldering.Transport.Read_Address_SlaveSolderingSend();
+                    var soldering = quickSolderings.Solderings.Where(one => one.SlaveAddress == response.SlaveAddress).FirstOrDefault();
                     // If no station matches the reported address, soldering is null and the
                     // exception is swallowed below, so unknown addresses are ignored.
                     soldering.IsInUse = true;
                     soldering.IsConnectStatus = true;
-                    belreRia.Update_SerialNumber(soldering);
-                    belreRia.Update_AllBytes(soldering);
+                    quickSolderings.Update_SerialNumber(soldering);
+                    quickSolderings.Update_AllBytes(soldering);
 
                     // The database save runs off this loop so the next read is not delayed; saves
                     // for the same station may overlap.
                     Task.Run(() =>
                     {
-                        belreRia.SaveToDb_Single(soldering);
+                        quickSolderings.SaveToDb_Single(soldering);
                     });
                 }
                 catch (Exception)

@@ -19,7 +19,7 @@ namespace BriteTra.QuickWorker
         /// <summary>
         /// 异步检测哪些台式已经连接
         /// </summary>
-        public static void DoWork_Check_Connection(ViewModel.BelreRia belreRia, BackgroundWorker backgroundWorker)
+        public static void DoWork_Check_Connection(ViewModel.QuickSolderings quickSolderings, BackgroundWorker backgroundWorker)
         {
             // Runs until the worker is cancelled, or forever if the worker is null.
             while (true)
@@ -30,7 +30,7 @@ namespace BriteTra.QuickWorker
                     return;
 
                 //查出所有的在使用则作操作
-                List<SolderingTs> listSolderingTs = belreRia.Solderings
+                List<SolderingTs> listSolderingTs = quickSolderings.Solderings
                     .Where(soldering => soldering.IsInUse == true && soldering.IsConnectStatus == false)
                     .ToList();
                 ObservableCollection<SolderingTs> observableCollection = new ObservableCollection<SolderingTs>(listSolderingTs);
@@ -44,7 +44,7 @@ namespace BriteTra.QuickWorker
                         {
                             // If Connection throws, the next line is skipped, so the flag only
                             // turns true after a successful connection.
-                            belreRia.ModbusSoldering.Connection(soldering.SlaveAddress);//当已经连接上后，则设为TRUE
+                            quickSolderings.ModbusSoldering.Connection(soldering.SlaveAddress);//当已经连接上后，则设为TRUE
                             soldering.IsConnectStatus = true;//当已经连接上后，则设为TRUE
                         }
                         catch (Exception  exception)
@@ -67,7 +67,7 @@ namespace BriteTra.QuickWorker
         /// <summary>
         /// 异步检测哪些台式已经断开
         /// </summary>
-        public static void DoWork_Check_Disconnection(ViewModel.BelreRia belreRia, BackgroundWorker backgroundWorker)
+        public static void DoWork_Check_Disconnection(ViewModel.QuickSolderings quickSolderings, BackgroundWorker backgroundWorker)
         {
             while (true)
             {
@@ -77,7 +77,7 @@ namespace BriteTra.QuickWorker
                     return;
 
                 //查出所有的在使用则作操作
-                List<SolderingTs> listSolderingTs = belreRia.Solderings
+                List<SolderingTs> listSolderingTs = quickSolderings.Solderings
                     .Where(soldering => soldering.IsInUse == true && soldering.IsConnectStatus == true)
                     .ToList();
                 ObservableCollection<SolderingTs> observableCollection = new ObservableCollection<SolderingTs>(listSolderingTs);
@@ -87,7 +87,7 @@ namespace BriteTra.QuickWorker
                     {
                         try
                         {
-                            belreRia.ModbusSoldering.Connection(soldering.SlaveAddress);
+                            quickSolderings.ModbusSoldering.Connection(soldering.SlaveAddress);
                         }
                         catch (Exception exception)
                         {

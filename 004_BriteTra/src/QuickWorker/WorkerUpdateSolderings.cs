@@ -16,7 +16,7 @@ namespace BriteTra.QuickWorker
         /// Polls connected stations until the worker asks to cancel. With a null worker it never
         /// returns.
         /// </summary>
-        public static void DoWork(BelreRia belreRia, BackgroundWorker backgroundWorker)
+        public static void DoWork(QuickSolderings quickSolderings, BackgroundWorker backgroundWorker)
         {
           
             while (true)
@@ -30,7 +30,7 @@ namespace BriteTra.QuickWorker
 
                 // The snapshot is taken with ToList, so the parallel loop does not enumerate the
                 // live collection while it may change.
-                var solderingsUsingAndConnected = belreRia.Solderings.Where(soldering => soldering.IsInUse
+                var solderingsUsingAndConnected = quickSolderings.Solderings.Where(soldering => soldering.IsInUse
                                                                  && soldering.IsConnectStatus).ToList();
 
                 var solderingAvaliables = new ObservableCollection<SolderingTs>(solderingsUsingAndConnected);
@@ -46,13 +46,13 @@ namespace BriteTra.QuickWorker
                         // the data grid fields are left alone.
                         if (soldering.IsReceivingWriting)
                         {
-                            var currentTemperature = belreRia.ModbusSoldering.Read_CurrentTemperature(soldering.SlaveAddress);
+                            var currentTemperature = quickSolderings.ModbusSoldering.Read_CurrentTemperature(soldering.SlaveAddress);
 
                             soldering.CurrentTemperature =  currentTemperature;
                         }
                         else
                         {
-                            byte[] bytesForDataGrid = belreRia.ModbusSoldering.Read_Bytes_ForDataGrid(soldering.SlaveAddress);
+                            byte[] bytesForDataGrid = quickSolderings.ModbusSoldering.Read_Bytes_ForDataGrid(soldering.SlaveAddress);
 
                             soldering.Update_ForDataGrid(bytesForDataGrid);
                         }

@@ -20,8 +20,8 @@ namespace BriteTra.ViewModel
 
         private QuickSerialPort _quickSerialPort;
         private QuickUsers _quickUser;
-        private CalleLio _calleLio;
-        private BelreRia _belreRia;
+        private QuickAllSolderingsSetting _quickAllSolderingsSetting;
+        private QuickSolderings _quickSolderings;
         private QuickRunWindowSetting _quickRunWindowSetting;
         private QuickTempRecords _quickTempRecords;
 
@@ -35,14 +35,14 @@ namespace BriteTra.ViewModel
       
             this._quickSerialPort = new QuickSerialPort(this._quickModel.QuickGlobalSettingSerialPort);
             this._quickUser = new QuickUsers(this._quickModel.QuickDbUsers, this._quickModel.QuickGlobalSettingUser);
-            // BelreRia takes the port from _quickSerialPort, so the serial port object has
+            // QuickSolderings takes the port from _quickSerialPort, so the serial port object has
             // to exist before this line.
-            this._belreRia = new BelreRia(this._quickModel.QuickDbSolderings, this._quickSerialPort.Port);
-            this._calleLio = new CalleLio(this._quickModel.QuickDbAllSolderingsSetting);
+            this._quickSolderings = new QuickSolderings(this._quickModel.QuickDbSolderings, this._quickSerialPort.Port);
+            this._quickAllSolderingsSetting = new QuickAllSolderingsSetting(this._quickModel.QuickDbAllSolderingsSetting);
             this._quickRunWindowSetting = new QuickRunWindowSetting(this._quickModel.QuickGlobalSettingRunWindow);
-            // Temperature records read from the soldering collection, so _belreRia must be
+            // Temperature records read from the soldering collection, so _quickSolderings must be
             // created first.
-            this._quickTempRecords = new QuickTempRecords(this._belreRia,
+            this._quickTempRecords = new QuickTempRecords(this._quickSolderings,
                                                           this._quickModel.QuickGlobalSettingRecordTemp);
 
             //initilize data base context
@@ -58,9 +58,9 @@ namespace BriteTra.ViewModel
             this._quickSerialPort.LoadFromSetting();
 
             //load from databases
-            this._belreRia.Load();
+            this._quickSolderings.Load();
             this._quickUser.Load();
-            this._calleLio.Load();
+            this._quickAllSolderingsSetting.Load();
             this._quickRunWindowSetting.Load();
 
             this._quickTempRecords.Load();
@@ -79,11 +79,11 @@ namespace BriteTra.ViewModel
 
             // Connection status is refreshed first, because the serial number and byte reads that
             // follow act on connected stations.
-            this._belreRia.Update_IsConnectStatus_SolderingsInUse();
-            this._belreRia.Update_SerialNumber_SolderingsConnected();
-            this._belreRia.Update_AllBytes_SolderingsConnected();
+            this._quickSolderings.Update_IsConnectStatus_SolderingsInUse();
+            this._quickSolderings.Update_SerialNumber_SolderingsConnected();
+            this._quickSolderings.Update_AllBytes_SolderingsConnected();
 
-            this._belreRia.SaveToDb_All();
+            this._quickSolderings.SaveToDb_All();
         }
 
        
@@ -114,14 +114,14 @@ namespace BriteTra.ViewModel
             get { return this._quickUser; }
         }
 
-        public CalleLio CalleLio
+        public QuickAllSolderingsSetting QuickAllSolderingsSetting
         {
-            get { return this._calleLio; }
+            get { return this._quickAllSolderingsSetting; }
         }
 
-        public BelreRia BelreRia
+        public QuickSolderings QuickSolderings
         {
-            get { return this._belreRia; }
+            get { return this._quickSolderings; }
         }
 
         public QuickRunWindowSetting QuickRunWindowSetting

@@ -26,12 +26,12 @@ namespace BriteTra.ViewModel
         private bool _isFahrenheit;
         private Dictionary<SolderingTs, TemperatureRecord> _temperatureRecords;
 
-        BelreRia _belreRia;
+        QuickSolderings _quickSolderings;
         QuickGlobalSettingRecordTemp _quickGlobalSettingRecordTemp;
 
-        public QuickTempRecords(BelreRia belreRia, QuickGlobalSettingRecordTemp quickGlobalSettingRecordTemp)
+        public QuickTempRecords(QuickSolderings quickSolderings, QuickGlobalSettingRecordTemp quickGlobalSettingRecordTemp)
         {
-            this._belreRia = belreRia;
+            this._quickSolderings = quickSolderings;
             this._quickGlobalSettingRecordTemp = quickGlobalSettingRecordTemp;
         }
 
@@ -65,7 +65,7 @@ namespace BriteTra.ViewModel
             _temperatureRecords = new Dictionary<SolderingTs, TemperatureRecord>();
             // Keyed by station. Dictionary.Add throws if the same SolderingTs appears twice in
             // Solderings.
-            foreach (SolderingTs solderingt in _belreRia.Solderings)
+            foreach (SolderingTs solderingt in _quickSolderings.Solderings)
             {
                 TemperatureRecords.Add(solderingt, new TemperatureRecord(solderingt.SlaveAddress));
             }

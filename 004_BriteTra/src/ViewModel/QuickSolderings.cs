@@ -9,7 +9,7 @@ using ZalriVo.Soldering;
 
 namespace BriteTra.ViewModel
 {
-    public class BelreRia
+    public class QuickSolderings
     {
         /// <summary>
         /// The value passed is a percentage within the range the caller gives, not an item count.
@@ -24,7 +24,7 @@ namespace BriteTra.ViewModel
         /// One ModbusSoldering is created for the port and shared by every station. All station
         /// addressing goes through SlaveAddress on this single link.
         /// </summary>
-        public BelreRia(QuickDbSolderings quickDbSolderings, SerialPort port)
+        public QuickSolderings(QuickDbSolderings quickDbSolderings, SerialPort port)
         {
             _quickDbSolderings = quickDbSolderings;
 

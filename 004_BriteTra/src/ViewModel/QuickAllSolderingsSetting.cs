@@ -3,11 +3,11 @@ namespace BriteTra.ViewModel
     /// <summary>
     /// Wraps the store so the settings are read once by Load and written back by Save.
     /// </summary>
-    public class CalleLio
+    public class QuickAllSolderingsSetting
     {
         private ZalriVo.Total.TotalSolderingSetting _totalSolderingSetting = null;
         private QuickStore.Model.QuickDbAllSolderingsSetting _quickDbAllSolderingsSetting = null;
-        public CalleLio(QuickStore.Model.QuickDbAllSolderingsSetting quickDbAllSolderingsSetting)
+        public QuickAllSolderingsSetting(QuickStore.Model.QuickDbAllSolderingsSetting quickDbAllSolderingsSetting)
         {
             _quickDbAllSolderingsSetting = quickDbAllSolderingsSetting;
         }
