@@ -7,7 +7,6 @@ using QuickStore;
 using BriteTra.QuickWorker;
 using BriteTra.Services;
 using BriteTra.ViewModel;
-using BriteTra.ViewModel.Commands;
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

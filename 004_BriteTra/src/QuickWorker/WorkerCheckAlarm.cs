@@ -1,4 +1,3 @@
-using ZalriVo.EnumHelper;
 using QuickModbus.Message;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

@@ -1,4 +1,3 @@
-using ZalriVo.EnumHelper;
 using System;
 using System.ComponentModel;
 using System.IO.Ports;

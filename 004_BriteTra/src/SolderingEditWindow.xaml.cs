@@ -23,7 +23,6 @@ namespace BriteTra
     using ZalriVo.User;
 
     using QuickModbus;
-    using QuickModbus.ModbusRtu;
 
     using QuickMessageBoxManager;
 
