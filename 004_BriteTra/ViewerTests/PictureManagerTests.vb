@@ -34,19 +34,19 @@ Public Class PictureManagerTests
         Assert.Equal(First, Manager.Path)
         Assert.Equal(400, Manager.Pic.Width)
         ' Letterboxed: a 200x100 picture fills 400x200 in the middle.
-        Assert.Equal(0, CType(Manager.Pic.Bipm, Bitmap).GetPixel(20, 50).A)
-        Assert.Equal(255, CType(Manager.Pic.Bipm, Bitmap).GetPixel(20, 200).A)
+        Assert.Equal(0, CType(Manager.Pic.Bmp, Bitmap).GetPixel(20, 50).A)
+        Assert.Equal(255, CType(Manager.Pic.Bmp, Bitmap).GetPixel(20, 200).A)
 
         Manager.NextPicture()
         Assert.Equal(IOHelper.AllPaths(1), Manager.Path)
         Manager.NextPicture()
         Assert.Equal(1, Manager.Index)
-        Manager.PrevousPicture()
+        Manager.PreviousPicture()
         Assert.Equal(First, Manager.Path)
 
         Manager.RotatePicture(PictureManager.RotationMode.Right)
-        Assert.Equal(255, CType(Manager.Pic.Bipm, Bitmap).GetPixel(200, 20).A)
-        Assert.Equal(0, CType(Manager.Pic.Bipm, Bitmap).GetPixel(20, 200).A)
+        Assert.Equal(255, CType(Manager.Pic.Bmp, Bitmap).GetPixel(200, 20).A)
+        Assert.Equal(0, CType(Manager.Pic.Bmp, Bitmap).GetPixel(20, 200).A)
         Manager.Dispose()
     End Sub
 

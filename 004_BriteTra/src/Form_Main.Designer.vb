@@ -38,7 +38,7 @@ Partial Class Form_Main
         Me.Main_Separator4 = New System.Windows.Forms.ToolStripSeparator()
         Me.Main_TSCB_ScreenSelect = New System.Windows.Forms.ToolStripComboBox()
         Me.Main_TSMI_NextScreen = New System.Windows.Forms.ToolStripMenuItem()
-        Me.Main_TSMI_PrevousScreen = New System.Windows.Forms.ToolStripMenuItem()
+        Me.Main_TSMI_PreviousScreen = New System.Windows.Forms.ToolStripMenuItem()
         CType(Me.PictureBox_Main, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.ContextMenuStrip_Main.SuspendLayout()
         Me.SuspendLayout()
@@ -56,7 +56,7 @@ Partial Class Form_Main
         '
         'ContextMenuStrip_Main
         '
-        Me.ContextMenuStrip_Main.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.Main_TSMI_CurrentPicture, Me.Main_Separator1, Me.Main_TSMI_RotateNormal, Me.Main_TSMI_RotateRight, Me.Main_TSMI_Rotate180, Me.Main_TSMI_RotateLeft, Me.Main_Separator2, Me.Main_TSMI_SwitchBGColor, Me.Main_Separator3, Me.Main_TSMI_ClearCache, Me.Main_Separator4, Me.Main_TSMI_NextScreen, Me.Main_TSMI_PrevousScreen, Me.Main_TSCB_ScreenSelect})
+        Me.ContextMenuStrip_Main.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.Main_TSMI_CurrentPicture, Me.Main_Separator1, Me.Main_TSMI_RotateNormal, Me.Main_TSMI_RotateRight, Me.Main_TSMI_Rotate180, Me.Main_TSMI_RotateLeft, Me.Main_Separator2, Me.Main_TSMI_SwitchBGColor, Me.Main_Separator3, Me.Main_TSMI_ClearCache, Me.Main_Separator4, Me.Main_TSMI_NextScreen, Me.Main_TSMI_PreviousScreen, Me.Main_TSCB_ScreenSelect})
         Me.ContextMenuStrip_Main.Name = "ContextMenuStrip_Main"
         Me.ContextMenuStrip_Main.Size = New System.Drawing.Size(205, 253)
         '
@@ -134,11 +134,11 @@ Partial Class Form_Main
         Me.Main_TSMI_NextScreen.Size = New System.Drawing.Size(204, 22)
         Me.Main_TSMI_NextScreen.Text = "Nach rechts"
         '
-        'Main_TSMI_PrevousScreen
+        'Main_TSMI_PreviousScreen
         '
-        Me.Main_TSMI_PrevousScreen.Name = "Main_TSMI_PrevousScreen"
-        Me.Main_TSMI_PrevousScreen.Size = New System.Drawing.Size(204, 22)
-        Me.Main_TSMI_PrevousScreen.Text = "Nach links"
+        Me.Main_TSMI_PreviousScreen.Name = "Main_TSMI_PreviousScreen"
+        Me.Main_TSMI_PreviousScreen.Size = New System.Drawing.Size(204, 22)
+        Me.Main_TSMI_PreviousScreen.Text = "Nach links"
         '
         'Form_Main
         '
@@ -170,7 +170,7 @@ Partial Class Form_Main
     Friend WithEvents Main_Separator4 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents Main_TSCB_ScreenSelect As System.Windows.Forms.ToolStripComboBox
     Friend WithEvents Main_TSMI_NextScreen As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents Main_TSMI_PrevousScreen As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Main_TSMI_PreviousScreen As System.Windows.Forms.ToolStripMenuItem
 
 End Class
 End Namespace

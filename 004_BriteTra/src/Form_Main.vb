@@ -1,7 +1,7 @@
 Namespace BriteTra
 Public Class Form_Main
     Private WithEvents Manager As New PictureManager
-    Private LastBipmLoadedFromPBox As Boolean = False
+    Private LastBmpLoadedFromPBox As Boolean = False
     Private WithEvents ScreenTSCB As TSCBHelper(Of ScreenMode, Screen)
     Private Settings As New SettingsManager( _
                                             New PropertyBinder("BGColor", Function() BackColor.ToArgb.ToString, Sub(Value) BackColor = Color.FromArgb(Convert.ToInt32(Value))), _
@@ -52,9 +52,9 @@ Public Class Form_Main
             ' A negative delta moves to the next picture, a positive one to the previous. A zero
             ' delta does nothing.
             If e.Delta < 0 Then
-                SwitchBipm(True)
+                SwitchBmp(True)
             ElseIf e.Delta > 0 Then
-                SwitchBipm(False)
+                SwitchBmp(False)
             End If
         End If
         MyBase.OnMouseWheel(e)
@@ -63,21 +63,21 @@ Public Class Form_Main
         If AllowInteraction Then
             Select Case e.KeyCode
                 Case Keys.Right
-                    SwitchBipm(True)
+                    SwitchBmp(True)
                 Case Keys.Left
-                    SwitchBipm(False)
+                    SwitchBmp(False)
                 Case Keys.Escape
                     Me.Close()
             End Select
         End If
         MyBase.OnKeyDown(e)
     End Sub
-    Private Sub SwitchBipm(ByVal TrueNext_FalsePrevous As Boolean)
+    Private Sub SwitchBmp(ByVal TrueNext_FalsePrevious As Boolean)
         Try
-            If TrueNext_FalsePrevous Then
+            If TrueNext_FalsePrevious Then
                 Manager.NextPicture()
             Else
-                Manager.PrevousPicture()
+                Manager.PreviousPicture()
             End If
             MessageManager.Clear()
         Catch ex As OutOfMemoryException
@@ -134,10 +134,10 @@ Public Class Form_Main
             ' last opening are shown.
             ScreenTSCB.SetItems(Screen.AllScreens)
             Dim CurrentScreen = Array.IndexOf(Screen.AllScreens, Screen.FromControl(Me))
-            ' NextScreen and PrevousScreen index AllScreens at plus or minus one. These flags are
+            ' NextScreen and PreviousScreen index AllScreens at plus or minus one. These flags are
             ' what keep those indices in range.
             Main_TSMI_NextScreen.Enabled = (CurrentScreen < Screen.AllScreens.Length - 1)
-            Main_TSMI_PrevousScreen.Enabled = (CurrentScreen > 0)
+            Main_TSMI_PreviousScreen.Enabled = (CurrentScreen > 0)
         Else
             Main_TSMI_RotateNormal.Enabled = False
             Main_TSMI_RotateRight.Enabled = False
@@ -146,7 +146,7 @@ Public Class Form_Main
             Main_TSMI_ClearCache.Enabled = False
             Main_TSCB_ScreenSelect.Enabled = False
             Main_TSMI_NextScreen.Enabled = False
-            Main_TSMI_PrevousScreen.Enabled = False
+            Main_TSMI_PreviousScreen.Enabled = False
             Main_TSMI_CurrentPicture.Text = "Kein Bild angegeben"
         End If
     End Sub
@@ -173,7 +173,7 @@ Public Class Form_Main
             BackColor = Color.Black
         End If
     End Sub
-    Private Sub ClearChache() Handles Main_TSMI_ClearCache.Click
+    Private Sub ClearCache() Handles Main_TSMI_ClearCache.Click
         Manager.RefreshCache()
     End Sub
 
@@ -183,7 +183,7 @@ Public Class Form_Main
         Me.Size = Target.Size
         Manager.ChangeTargetSize(Me.Width, Me.Height)
     End Sub
-    Private Sub PrevousScreen() Handles Main_TSMI_PrevousScreen.Click
+    Private Sub PreviousScreen() Handles Main_TSMI_PreviousScreen.Click
         Dim Target = Screen.AllScreens(Array.IndexOf(Screen.AllScreens, Screen.FromControl(Me)) - 1).Bounds
         Me.Location = Target.Location
         Me.Size = Target.Size
@@ -193,26 +193,26 @@ Public Class Form_Main
         ContextMenuStrip_Main.Close()
         SelectScreenModeFromIndex()
         ' The manager is resized only when the selection actually changed.
-        If ScreenTSCB.SelectedIndex <> ScreenTSCB.PrevousIndex Then
+        If ScreenTSCB.SelectedIndex <> ScreenTSCB.PreviousIndex Then
             Manager.ChangeTargetSize(Me.Width, Me.Height)
         End If
     End Sub
 
     Private Sub PBoxPaint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles PictureBox_Main.Paint
         ' While a message is shown, the previous picture is drawn instead of the current one.
-        Dim Picutre = If(MessageManager.Visible, Manager.TempPrevousPic, Manager.Pic)
-        If Manager.IsInitialized AndAlso Picutre IsNot Nothing AndAlso Not Manager.DisablePicture AndAlso Not Picutre.IsDisposed Then
+        Dim ShownPicture = If(MessageManager.Visible, Manager.TempPreviousPic, Manager.Pic)
+        If Manager.IsInitialized AndAlso ShownPicture IsNot Nothing AndAlso Not Manager.DisablePicture AndAlso Not ShownPicture.IsDisposed Then
             Try
-                With Picutre
+                With ShownPicture
                     ' Animated pictures are scaled into their rectangle while the bitmap is
                     ' reserved. Other pictures are drawn unscaled at the origin.
                     If .IsAnimated Then
                         e.Graphics.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
-                        .ReserveBipm()
-                        e.Graphics.DrawImage(.Bipm, .Rectangle)
-                        .UnReserveBipm()
+                        .ReserveBmp()
+                        e.Graphics.DrawImage(.Bmp, .Rectangle)
+                        .UnReserveBmp()
                     Else
-                        e.Graphics.DrawImage(.Bipm, 0, 0)
+                        e.Graphics.DrawImage(.Bmp, 0, 0)
                     End If
                 End With
             Catch ex As OutOfMemoryException

@@ -21,10 +21,10 @@ Public Class Picture
         End Get
     End Property
 
-    Private _Bipm As Image
-    Public ReadOnly Property Bipm As Image
+    Private _Bmp As Image
+    Public ReadOnly Property Bmp As Image
         Get
-            Return _Bipm
+            Return _Bmp
         End Get
     End Property
 
@@ -35,7 +35,7 @@ Public Class Picture
     Public ReadOnly Property IsDisposed As Boolean
         Get
             Try
-                Dim CurrentWidth = _Bipm.Width
+                Dim CurrentWidth = _Bmp.Width
 
                 Return False
             Catch ex As Exception
@@ -59,13 +59,13 @@ Public Class Picture
 
     Public ReadOnly Property Width As Integer
         Get
-            Return _Bipm.Width
+            Return _Bmp.Width
         End Get
     End Property
 
     Public ReadOnly Property Height As Integer
         Get
-            Return _Bipm.Height
+            Return _Bmp.Height
         End Get
     End Property
 
@@ -84,7 +84,7 @@ Public Class Picture
         End Get
     End Property
 
-    Private _BipmStream As IO.Stream
+    Private _BmpStream As IO.Stream
 
     Private WithEvents _Animator As Animator
 #End Region
@@ -97,18 +97,18 @@ Public Class Picture
         ' GDI+ needs the stream open for the image's whole lifetime, since frames are read from it
         ' during animation. The stream is released in Dispose.
         If _IsAnimated Then
-            _BipmStream = New IO.FileStream(_Path, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
+            _BmpStream = New IO.FileStream(_Path, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
             Try
-                _Bipm = Image.FromStream(_BipmStream)
+                _Bmp = Image.FromStream(_BmpStream)
             Catch
-                _BipmStream.Dispose()
+                _BmpStream.Dispose()
                 Throw
             End Try
-            _Animator = New Animator(_Bipm)
+            _Animator = New Animator(_Bmp)
 
         Else
             ' New Bitmap from a path keeps the file locked until the bitmap is disposed.
-            _Bipm = New Bitmap(_Path)
+            _Bmp = New Bitmap(_Path)
 
         End If
     End Sub
@@ -119,10 +119,10 @@ Public Class Picture
     Public Sub New(ByVal OriginalBitmap As Bitmap, ByVal HandleAsAnimated As Boolean)
         _IsAnimated = HandleAsAnimated
 
-        _Bipm = OriginalBitmap
+        _Bmp = OriginalBitmap
 
         If _IsAnimated Then
-            _Animator = New Animator(_Bipm)
+            _Animator = New Animator(_Bmp)
 
         End If
     End Sub
@@ -130,19 +130,19 @@ Public Class Picture
 
 #Region "Rotate"
     Public Sub Rotate(ByVal Mode As RotateFlipType)
-        _Bipm.RotateFlip(Mode)
+        _Bmp.RotateFlip(Mode)
     End Sub
 
     ''' <summary>
-    ''' Takes the monitor on the image object. Each call must be paired with UnReserveBipm on the
+    ''' Takes the monitor on the image object. Each call must be paired with UnReserveBmp on the
     ''' same thread.
     ''' </summary>
-    Public Sub ReserveBipm()
-        Threading.Monitor.Enter(_Bipm)
+    Public Sub ReserveBmp()
+        Threading.Monitor.Enter(_Bmp)
     End Sub
 
-    Public Sub UnReserveBipm()
-        Threading.Monitor.Exit(_Bipm)
+    Public Sub UnReserveBmp()
+        Threading.Monitor.Exit(_Bmp)
     End Sub
 #End Region
 
@@ -181,9 +181,9 @@ Public Class Picture
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
             If disposing Then
-                _Bipm.Dispose()
-                If Not _BipmStream Is Nothing Then
-                    _BipmStream.Dispose()
+                _Bmp.Dispose()
+                If Not _BmpStream Is Nothing Then
+                    _BmpStream.Dispose()
                 End If
                 If Not _Animator Is Nothing Then
                     _Animator.Dispose()

@@ -6,7 +6,7 @@ Namespace BriteTra
 Public Class PictureManager
     Implements IDisposable
 
-    Private Enum TryCreateBipmState
+    Private Enum TryCreateBmpState
         ' Starten
         Start = 0
         ' Cache aufräumen und erneut versuchen
@@ -73,10 +73,10 @@ Public Class PictureManager
         End Get
     End Property
 
-    Private _TempPrevousPic As Picture = Nothing
-    Public ReadOnly Property TempPrevousPic As Picture
+    Private _TempPreviousPic As Picture = Nothing
+    Public ReadOnly Property TempPreviousPic As Picture
         Get
-            Return _TempPrevousPic
+            Return _TempPreviousPic
         End Get
     End Property
 
@@ -123,13 +123,13 @@ Public Class PictureManager
     Public Event PictureChanged()
 
     ''' <summary>
-    ''' Does nothing at the last picture. The outgoing picture is held in TempPrevousPic while the
+    ''' Does nothing at the last picture. The outgoing picture is held in TempPreviousPic while the
     ''' next one loads, so a redraw during loading can still show it. If loading throws, _Index has
     ''' already moved and the slot stays Nothing.
     ''' </summary>
     Public Sub NextPicture()
         If _Index < Paths.Length - 1 Then
-            _TempPrevousPic = PictureCache(_Index)
+            _TempPreviousPic = PictureCache(_Index)
             ' Stops the outgoing animation; the picture itself stays cached.
             UnLoadCurrent()
 
@@ -138,15 +138,15 @@ Public Class PictureManager
             CheckCache()
             LoadCurrent()
 
-            _TempPrevousPic = Nothing
+            _TempPreviousPic = Nothing
 
             RaiseEvent PictureChanged()
         End If
     End Sub
 
-    Public Sub PrevousPicture()
+    Public Sub PreviousPicture()
         If _Index > 0 Then
-            _TempPrevousPic = PictureCache(_Index)
+            _TempPreviousPic = PictureCache(_Index)
             UnLoadCurrent()
 
             _Index -= 1
@@ -154,7 +154,7 @@ Public Class PictureManager
             CheckCache()
             LoadCurrent()
 
-            _TempPrevousPic = Nothing
+            _TempPreviousPic = Nothing
 
             RaiseEvent PictureChanged()
         End If
@@ -211,7 +211,7 @@ Public Class PictureManager
                 Try
                     NewPicture = New Picture(Paths(_Index))
                 Catch ex As OutOfMemoryException
-                    ' Clears TempPrevousPic so no outgoing image lingers for a file that failed.
+                    ' Clears TempPreviousPic so no outgoing image lingers for a file that failed.
                     ' Only OutOfMemoryException is translated here, and the slot stays Nothing.
                     CurrentBitmapInvalid()
                     Throw New InvalidBitmapException(Paths(_Index), ex)
@@ -233,20 +233,20 @@ Public Class PictureManager
 
                 ' The working bitmap spans the whole target; the image is centred in it and the
                 ' rest stays transparent.
-                Dim WorkingBipm As New Bitmap(TargetWidth, TargetHeight)
+                Dim WorkingBmp As New Bitmap(TargetWidth, TargetHeight)
 
                 MessageManager.Update(20)
 
-                Dim OriginalBipm As Bitmap = Nothing
+                Dim OriginalBmp As Bitmap = Nothing
 
                 Try
                     Try
-                        OriginalBipm = New Bitmap(Paths(_Index))
+                        OriginalBmp = New Bitmap(Paths(_Index))
                     Catch ex As ArgumentException
                         CurrentBitmapInvalid()
-                        ' WorkingBipm is not yet owned by a Picture, so it has to be disposed here
+                        ' WorkingBmp is not yet owned by a Picture, so it has to be disposed here
                         ' before rethrowing.
-                        WorkingBipm.Dispose()
+                        WorkingBmp.Dispose()
 
                         Throw New InvalidBitmapException(Paths(_Index), ex)
                     End Try
@@ -257,34 +257,34 @@ Public Class PictureManager
                     Select Case Mode
                         Case RotationMode.Normal
                         Case RotationMode.Right
-                            OriginalBipm.RotateFlip(RotateFlipType.Rotate90FlipNone)
+                            OriginalBmp.RotateFlip(RotateFlipType.Rotate90FlipNone)
                         Case RotationMode.UpsideDown
-                            OriginalBipm.RotateFlip(RotateFlipType.Rotate180FlipNone)
+                            OriginalBmp.RotateFlip(RotateFlipType.Rotate180FlipNone)
                         Case RotationMode.Left
-                            OriginalBipm.RotateFlip(RotateFlipType.Rotate270FlipNone)
+                            OriginalBmp.RotateFlip(RotateFlipType.Rotate270FlipNone)
                     End Select
 
                     MessageManager.Update(50)
 
-                    Using G As Graphics = Graphics.FromImage(WorkingBipm)
+                    Using G As Graphics = Graphics.FromImage(WorkingBmp)
                         G.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
 
                         MessageManager.Update(60)
 
-                        G.DrawImage(OriginalBipm, Resizer.Resize(OriginalBipm.Width, OriginalBipm.Height, TargetWidth, TargetHeight))
+                        G.DrawImage(OriginalBmp, Resizer.Resize(OriginalBmp.Width, OriginalBmp.Height, TargetWidth, TargetHeight))
                     End Using
 
                     MessageManager.Update(70)
                 Finally
                     ' The full-size original is always released; only the scaled copy is cached.
-                    If Not OriginalBipm Is Nothing Then
-                        OriginalBipm.Dispose()
-                        OriginalBipm = Nothing
+                    If Not OriginalBmp Is Nothing Then
+                        OriginalBmp.Dispose()
+                        OriginalBmp = Nothing
                     End If
                 End Try
 
                 ' Not animated: there is no Animator, so this picture never raises FrameChanged.
-                Dim NewPicture As New Picture(WorkingBipm, False)
+                Dim NewPicture As New Picture(WorkingBmp, False)
 
                 MessageManager.Update(85)
 
@@ -297,7 +297,7 @@ Public Class PictureManager
     End Sub
 
     Private Sub CurrentBitmapInvalid()
-        _TempPrevousPic = Nothing
+        _TempPreviousPic = Nothing
     End Sub
 #End Region
 
@@ -308,7 +308,7 @@ Public Class PictureManager
     ''' </summary>
     Public Sub RefreshCache()
         _DisablePicture = True
-        DisposeAllBipms()
+        DisposeAllBmps()
         CheckCache()
         LoadCurrent()
         RaiseEvent PictureChanged()
@@ -331,34 +331,34 @@ Public Class PictureManager
     ''' <summary>
     ''' Frees the cached picture with the most pixels. Returns False when every slot is empty.
     ''' </summary>
-    Private Function DisposeLargestBipm() As Boolean
-        Dim LargestBipmIndex As Integer = -1
-        Dim LargestBipmSize As Integer = 0
+    Private Function DisposeLargestBmp() As Boolean
+        Dim LargestBmpIndex As Integer = -1
+        Dim LargestBmpSize As Integer = 0
 
         For I As Integer = 0 To PictureCache.Length - 1
 
             If Not PictureCache(I) Is Nothing Then
                 Dim Size = PictureCache(I).Width * PictureCache(I).Height
-                If Size > LargestBipmSize Then
-                    LargestBipmSize = Size
-                    LargestBipmIndex = I
+                If Size > LargestBmpSize Then
+                    LargestBmpSize = Size
+                    LargestBmpIndex = I
                 End If
             End If
         Next
 
-        If LargestBipmIndex = -1 Then
+        If LargestBmpIndex = -1 Then
             Return False
 
         Else
-            PictureCache(LargestBipmIndex).Dispose()
-            PictureCache(LargestBipmIndex) = Nothing
+            PictureCache(LargestBmpIndex).Dispose()
+            PictureCache(LargestBmpIndex) = Nothing
 
             Return True
 
         End If
     End Function
 
-    Private Sub DisposeAllBipms()
+    Private Sub DisposeAllBmps()
         MessageManager.Update("Leere Cache...", 0, True)
 
         Dim StepSize As Integer = If(PictureCache.Length < 100, 1, PictureCache.Length \ 100)
@@ -392,7 +392,7 @@ Public Class PictureManager
     Protected Overridable Sub Dispose(ByVal disposing As Boolean)
         If Not Me.disposedValue Then
             If disposing Then
-                If Not PictureCache Is Nothing Then DisposeAllBipms()
+                If Not PictureCache Is Nothing Then DisposeAllBmps()
                 PictureCache = Nothing
                 Paths = Nothing
                 _Index = Nothing

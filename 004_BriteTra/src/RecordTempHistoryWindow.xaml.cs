@@ -103,9 +103,9 @@ namespace BriteTra
             // The cast throws if nothing is selected.
             ViewModel.QuickDirectoryRecord selectedItem = (ViewModel.QuickDirectoryRecord)this.TreeViewDirectory.SelectedItem;
             DirectoryInfo directoryInfo = selectedItem.Info;
-            object c1 = Application.Current.TryFindResource("RtswMsgDelete");
-            object c2 = Application.Current.TryFindResource("RtswMsgSubDirFile");
-            string content = string.Format("{0}{1}{2}", c1, directoryInfo.Name, c2);
+            object deleteText = Application.Current.TryFindResource("RtswMsgDelete");
+            object subDirFileText = Application.Current.TryFindResource("RtswMsgSubDirFile");
+            string content = string.Format("{0}{1}{2}", deleteText, directoryInfo.Name, subDirFileText);
             // ToString throws if the resource key is missing.
             string title = Application.Current.TryFindResource("RtswMsgDeleteDirectory").ToString();
             MessageBoxResult result = MessageBox.Show(content, title, MessageBoxButton.YesNo);

@@ -14,9 +14,9 @@ Public Class Resizer
 
         ' Ratios are height over width; a smaller ratio means a relatively wider shape.
         Dim TargetM As Double = TargetHeight / TargetWidth
-        Dim BipmM As Double = SourceHeight / SourceWidth
+        Dim BmpM As Double = SourceHeight / SourceWidth
 
-        If TargetM < BipmM Then
+        If TargetM < BmpM Then
             ' Assigning the Double result to Integer rounds to the nearest value rather than
             ' truncating.
             Width = TargetHeight / SourceHeight * SourceWidth
@@ -25,7 +25,7 @@ Public Class Resizer
             Left = (TargetWidth - Width) \ 2
             Top = 0
 
-        ElseIf TargetM > BipmM Then
+        ElseIf TargetM > BmpM Then
             Width = TargetWidth
             Height = TargetWidth / SourceWidth * SourceHeight
 

@@ -217,7 +217,7 @@ namespace BriteTra
         }
 
         // 更新：过滤
-        private int DataGrid_UpdateUI_Filter_SolderingConnceted_GetCount()
+        private int DataGrid_UpdateUI_Filter_SolderingConnected_GetCount()
         {
             if (DataGridSolderingsInUse.ItemsSource != null)
             {

@@ -23,10 +23,10 @@ Namespace BriteTra
             End Get
         End Property
 
-        Private _PrevousIndex As Integer = -1
-        Public ReadOnly Property PrevousIndex As Integer
+        Private _PreviousIndex As Integer = -1
+        Public ReadOnly Property PreviousIndex As Integer
             Get
-                Return _PrevousIndex
+                Return _PreviousIndex
             End Get
         End Property
 
@@ -46,7 +46,7 @@ Namespace BriteTra
         Public Sub SetItems(NewItems() As TList)
             RemoveHandler TSCB.SelectedIndexChanged, AddressOf ReRaiseEvent_IndexChanged
             Items = NewItems
-            Dim PrevousIndex As Integer = TSCB.SelectedIndex
+            Dim PreviousIndex As Integer = TSCB.SelectedIndex
             TSCB.Items.Clear()
             For Each NewFixedEntry In FixedEntries
                 TSCB.Items.Add(FixedConverter.Invoke(NewFixedEntry))
@@ -57,11 +57,11 @@ Namespace BriteTra
             ' With no earlier selection, the first fixed entry is chosen. An index past the new
             ' end falls back to the first list item, or to the last fixed entry when the list is
             ' empty.
-            If (PrevousIndex = -1) Then
+            If (PreviousIndex = -1) Then
                 TSCB.SelectedIndex = 0
-                _PrevousIndex = 0
-            ElseIf (PrevousIndex < FixedEntries.Length + Items.Length) Then
-                TSCB.SelectedIndex = PrevousIndex
+                _PreviousIndex = 0
+            ElseIf (PreviousIndex < FixedEntries.Length + Items.Length) Then
+                TSCB.SelectedIndex = PreviousIndex
             ElseIf (Items.Length = 0) Then
                 TSCB.SelectedIndex = FixedEntries.Length - 1
             Else
@@ -79,7 +79,7 @@ Namespace BriteTra
             End If
         End Sub
         ''' <summary>
-        ''' Changes the selection without raising IndexChanged and without updating PrevousIndex.
+        ''' Changes the selection without raising IndexChanged and without updating PreviousIndex.
         ''' </summary>
         Public Sub TrySetIndexWithoutApplying(NewIndex As Integer)
             RemoveHandler TSCB.SelectedIndexChanged, AddressOf ReRaiseEvent_IndexChanged
@@ -88,10 +88,10 @@ Namespace BriteTra
         End Sub
 
         Private Sub ReRaiseEvent_IndexChanged(sender As Object, e As EventArgs)
-            ' Handlers still see PrevousIndex as the index before this change, because it is
+            ' Handlers still see PreviousIndex as the index before this change, because it is
             ' updated only after they run.
             RaiseEvent IndexChanged()
-            _PrevousIndex = TSCB.SelectedIndex
+            _PreviousIndex = TSCB.SelectedIndex
         End Sub
 
     End Class

@@ -220,7 +220,7 @@ namespace BriteTra
         /// Handles the buzzer Off button: it writes false with the same skip and success rules as
         /// On.
         /// </summary>
-        private void ButtoffBuzzOn_Click(object sender, RoutedEventArgs e)
+        private void ButtonBuzzOff_Click(object sender, RoutedEventArgs e)
         {
             if (ListBoxSolderings.SelectedItems.Count == 0)
             {

@@ -748,17 +748,17 @@ namespace BriteTra
                 Cursor = Cursors.AppStarting;
                 // If any selected station is a TS1200, the narrower range
                 // below applies.
-                bool isHCS1200 = false;
+                bool isTS1200 = false;
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200 || solderingView.Type == TS_Type.TS1200)
+                    if (solderingView.Type == TS_Type.TS1200)
                     {
-                        isHCS1200 = true;
+                        isTS1200 = true;
                         break;
                     }
                 }
                 bool isOverRange = false;
-                if (isHCS1200)
+                if (isTS1200)
                 {
                     if (!_totalSolderingSetting.IsFahrenheit)
                     {
@@ -842,17 +842,17 @@ namespace BriteTra
                     return;
                 }
                 Cursor = Cursors.AppStarting;
-                bool isHCS1200 = false;
+                bool isTS1200 = false;
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200 || solderingView.Type == TS_Type.TS1200)
+                    if (solderingView.Type == TS_Type.TS1200)
                     {
-                        isHCS1200 = true;
+                        isTS1200 = true;
                         break;
                     }
                 }
                 bool isOverRange = false;
-                if (isHCS1200)
+                if (isTS1200)
                 {
                     if (!_totalSolderingSetting.IsFahrenheit)
                     {
@@ -921,17 +921,17 @@ namespace BriteTra
                     return;
                 }
                 Cursor = Cursors.AppStarting;
-                bool isHCS1200 = false;
+                bool isTS1200 = false;
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200 || solderingView.Type == TS_Type.TS1200)
+                    if (solderingView.Type == TS_Type.TS1200)
                     {
-                        isHCS1200 = true;
+                        isTS1200 = true;
                         break;
                     }
                 }
                 bool isOverRange = false;
-                if (isHCS1200)
+                if (isTS1200)
                 {
                     if (!_totalSolderingSetting.IsFahrenheit)
                     {
@@ -1002,17 +1002,17 @@ namespace BriteTra
                     return;
                 }
                 Cursor = Cursors.AppStarting;
-                bool isHCS1200 = false;
+                bool isTS1200 = false;
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200 || solderingView.Type == TS_Type.TS1200)
+                    if (solderingView.Type == TS_Type.TS1200)
                     {
-                        isHCS1200 = true;
+                        isTS1200 = true;
                         break;
                     }
                 }
                 bool isOverRange = false;
-                if (isHCS1200)
+                if (isTS1200)
                 {
                     if (!_totalSolderingSetting.IsFahrenheit)
                     {
@@ -1083,17 +1083,17 @@ namespace BriteTra
                     return;
                 }
                 Cursor = Cursors.AppStarting;
-                bool isHCS1200 = false;
+                bool isTS1200 = false;
                 foreach (SolderingTs solderingView in lstSolderings.SelectedItems)
                 {
-                    if (solderingView.Type == TS_Type.TS1200 || solderingView.Type == TS_Type.TS1200)
+                    if (solderingView.Type == TS_Type.TS1200)
                     {
-                        isHCS1200 = true;
+                        isTS1200 = true;
                         break;
                     }
                 }
                 bool isOverRange = false;
-                if (isHCS1200)
+                if (isTS1200)
                 {
                     if (!_totalSolderingSetting.IsFahrenheit)
                     {

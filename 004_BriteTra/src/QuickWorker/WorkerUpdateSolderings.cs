@@ -33,12 +33,12 @@ namespace BriteTra.QuickWorker
                 var solderingsUsingAndConnected = quickSolderings.Solderings.Where(soldering => soldering.IsInUse
                                                                  && soldering.IsConnectStatus).ToList();
 
-                var solderingAvaliables = new ObservableCollection<SolderingTs>(solderingsUsingAndConnected);
+                var availableSolderings = new ObservableCollection<SolderingTs>(solderingsUsingAndConnected);
 
-                if (solderingAvaliables.Count == 0)
+                if (availableSolderings.Count == 0)
                    continue;
 
-                Parallel.ForEach(solderingAvaliables, (soldering) =>
+                Parallel.ForEach(availableSolderings, (soldering) =>
                 {
                     try
                     {

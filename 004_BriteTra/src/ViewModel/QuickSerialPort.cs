@@ -157,17 +157,17 @@ namespace BriteTra.ViewModel
                 OnPropertyChanged("IsPortOK");
             }
         }
-        bool _isReadWiriteOK;
+        bool _isReadWriteOK;
         /// <summary>
         /// Nothing in this class sets this, so it holds whatever callers last assigned.
         /// </summary>
-        public bool IsReadWiriteOK
+        public bool IsReadWriteOK
         {
-            get { return _isReadWiriteOK; }
+            get { return _isReadWriteOK; }
             set
             {
-                _isReadWiriteOK = value;
-                OnPropertyChanged("IsReadWiriteOK");
+                _isReadWriteOK = value;
+                OnPropertyChanged("IsReadWriteOK");
             }
         }
 

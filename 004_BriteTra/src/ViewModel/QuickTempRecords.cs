@@ -65,9 +65,9 @@ namespace BriteTra.ViewModel
             _temperatureRecords = new Dictionary<SolderingTs, TemperatureRecord>();
             // Keyed by station. Dictionary.Add throws if the same SolderingTs appears twice in
             // Solderings.
-            foreach (SolderingTs solderingt in _quickSolderings.Solderings)
+            foreach (SolderingTs soldering in _quickSolderings.Solderings)
             {
-                TemperatureRecords.Add(solderingt, new TemperatureRecord(solderingt.SlaveAddress));
+                TemperatureRecords.Add(soldering, new TemperatureRecord(soldering.SlaveAddress));
             }
 
             _dateTime = new DateTime();
