@@ -59,12 +59,9 @@ namespace QuickStore
                 #endregion
 
                 #region 建立共享参数
-                
-                //---------------- 建立共享参数
                 categoryTemp.CategoryId = 1;
                 categoryTemp.CategoryName = "Soldering";
 
-                //(1)
                 solderingWorkStatus = new SolderingWorkStatusDetail()
                 {
                     SolderingWorkStatusDetailId = 1,
@@ -89,8 +86,6 @@ namespace QuickStore
 
                 #region 建立资料物件
 
-                //---------------- 建立资料物件  
-                //(2)
                 for (index = 1; index < 15; ++index)
                 {
                     // Builds stations with slave addresses 1 to 14.
