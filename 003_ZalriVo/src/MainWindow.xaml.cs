@@ -300,7 +300,7 @@ namespace ZalriVo
 
         #endregion
 
-        #region My code added for test code of the project, called by XAML button
+        #region Button handlers
 
         /// <summary>
         /// Runs the whole seeding on the UI thread, so the window does not respond until the saves
