@@ -69,8 +69,6 @@ namespace BriteTra.ViewModel
             {
                 TemperatureRecords.Add(soldering, new TemperatureRecord(soldering.SlaveAddress));
             }
-
-            _dateTime = new DateTime();
             _dateTime = DateTime.Now;
             ChangeDayFolder(ref _dateTime);
 
@@ -89,8 +87,6 @@ namespace BriteTra.ViewModel
             _quickGlobalSettingRecordTemp.RecordTempAxisYMaximum = _recordTempAxisYMaximum;
             _quickGlobalSettingRecordTemp.StartTimeSeconds = _startTimeSeconds;
             _quickGlobalSettingRecordTemp.EndTimeSeconds = _endTimeSeconds;
-
-            _dateTime = new DateTime();
             _dateTime = DateTime.Now;
             ChangeDayFolder(ref _dateTime);
         }
